@@ -1,0 +1,80 @@
+Imports System.Drawing.Imaging
+Imports System.Runtime.InteropServices
+Imports System.Drawing
+Class BMPFile
+    Implements IFileHandler
+
+    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+        mfd.addFilter("Windows Bitmap File", "*.BMP")
+    End Sub
+
+    Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal percent As IProgressionViewer) As IFile Implements IFileHandler.handleData
+        Dim buf(53) As Byte
+        data.getRealData(buf, 0, 0, 54)
+        If Not DataConverter.byte2String(buf, 0, 2) = "BM" Then Return Nothing
+        If Not DataConverter.readInt32(buf, 2) = data.getSize Then Return Nothing
+        If Not DataConverter.readInt32(buf, 6) = 0 Then Return Nothing
+        Dim offset As Integer, fx As Integer
+        offset = DataConverter.readInt32(buf, 10)
+        If Not DataConverter.readInt32(buf, 14) = 40 Then Return Nothing
+        Dim width, height, bit As Integer
+        width = DataConverter.readInt32(buf, 18)
+        height = DataConverter.readInt32(buf, 22)
+        If Not DataConverter.readInt16(buf, 26) = 1 Then Return Nothing
+        bit = DataConverter.readInt16(buf, 28)
+        fx = DataConverter.readInt32(buf, 30)
+        If Not fx = 0 Then Return Nothing
+        If width <= 0 OrElse height <= 0 OrElse offset < 0 Then Return Nothing
+        Dim pixelBytes As Double = Math.Floor(CDbl(width) * CDbl(height) * CDbl(Math.Max(bit, 1)) / 8.0)
+        If CDbl(offset) + pixelBytes > CDbl(data.getSize) Then Return Nothing
+        Dim p As New Bitmap(width, height, PixelFormat.Format32bppArgb)
+        Dim img As BitmapData
+        If bit = 32 Then
+            img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb)
+            Dim b((width * height * 4) - 1) As Byte
+            data.getRealData(b, 0, offset, b.Length)
+            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            p.UnlockBits(img)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        ElseIf bit = 24 Then
+            img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format24bppRgb)
+            Dim b((width * height * 3) - 1) As Byte
+            data.getRealData(b, 0, offset, b.Length)
+            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            p.UnlockBits(img)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        ElseIf bit = 16 Then
+            img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format16bppRgb565)
+            Dim b((width * height * 2) - 1) As Byte
+            data.getRealData(b, 0, offset, b.Length)
+            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            p.UnlockBits(img)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        ElseIf bit = 8 Then
+            p = New Bitmap(width, height, PixelFormat.Format8bppIndexed)
+            img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format8bppIndexed)
+            Dim b() As Byte = New Byte(width * height - 1) {}
+            data.getRealData(b, 0, offset, b.Length)
+            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            p.UnlockBits(img)
+            b = New Byte(1023) {}
+            data.getRealData(b, 0, 54, 1024)
+            Dim x As Integer = 256
+            Dim pal As ColorPalette = p.Palette
+            While x > 0
+                x -= 1
+                pal.Entries(x) = Color.FromArgb(b(x * 4), b(x * 4 + 1), b(x * 4 + 2))
+            End While
+            p.Palette = pal
+            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        ElseIf bit = 4 Then
+            img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format4bppIndexed)
+            Dim b(width * height \ 2 - 1) As Byte
+            data.getRealData(b, 0, offset, b.Length)
+            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            p.UnlockBits(img)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+        End If
+        Return New ImageFile(name, p)
+    End Function
+End Class
