@@ -8,6 +8,10 @@ Public Class VideoStream
     Public name As String
     Public otherFooter() As Byte
     ''' <summary>
+    ''' The pixel aspect ratio header (the program's RIFFvpar), Nothing when the stream has none.
+    ''' </summary>
+    Public par As Object
+    ''' <summary>
     ''' Being private, this forces callers to build a stream from a header and footer.
     ''' </summary>
     Private Sub New()
@@ -17,5 +21,8 @@ Public Class VideoStream
         Me.bmpInfoHdr = streamFooter.bmpInfoHdr
         Me.stmHeader = streamHeader
         Me.otherFooter = streamFooter.others
+    End Sub
+    ' TEMPORARY placeholder (issue 3 writes it)
+    Public Sub exportScriptFile120(ByVal writer As IO.StreamWriter)
     End Sub
 End Class

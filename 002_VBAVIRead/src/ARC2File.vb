@@ -1,7 +1,7 @@
 Class ARC2File
     Implements IFileHandler
 
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
 
     End Sub
 

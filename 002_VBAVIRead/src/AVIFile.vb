@@ -43,7 +43,7 @@ Public Class AVIFile
         'build hdrl>avih,junk
 
         DataConverter.string2Byte("AVI ", strhNode.subType, 0)
-        avihNode.dwFlags = AVIFlags.HaveIndex Or AVIFlags.TrustCkType
+        avihNode.dwFlags = AVIFlags.HASINDEX Or AVIFlags.TrustCkType
 
         avihNode.dwHeight = video.bmpInfoHdr.biHeight
         avihNode.dwInitialFrames = 0

@@ -4,7 +4,7 @@ Imports System.Drawing
 Class BMPFile
     Implements IFileHandler
 
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("Windows Bitmap File", "*.BMP")
     End Sub
 

@@ -1,7 +1,7 @@
 Class BNDFile
     Implements IFileHandler
 
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("BND File", "*.BND")
     End Sub
 

@@ -19,6 +19,13 @@ Public Class DataConverter
             Return buffer(offset) + (buffer(offset + 1) And 127) * 256 - 32768
         End If
     End Function
+    Public Shared Function readMInt16(ByVal buffer() As Byte, ByVal offset As Integer) As Integer
+        If (buffer(offset) And &H80) = 0 Then
+            Return buffer(offset + 1) + buffer(offset) * &H100
+        Else
+            Return buffer(offset + 1) + (buffer(offset) And &H7F) * &H100 - &H8000
+        End If
+    End Function
     Public Shared Function readUInt16(ByVal buffer() As Byte, ByVal offset As Integer) As Integer
         Return buffer(offset) + buffer(offset + 1) * 256
     End Function
@@ -100,6 +107,16 @@ Public Class DataConverter
             Return val + Int32.MinValue
         Else
             Return val
+        End If
+    End Function
+    Friend Shared Function readMUInt32(ByVal buffer() As Byte, ByVal offset As Integer) As Long
+        Dim tmpLng As Long
+        tmpLng = readMInt32(buffer, offset)
+
+        If buffer(offset) >= &H80 Then
+            Return tmpLng + 4294967296
+        Else
+            Return tmpLng
         End If
     End Function
     Friend Shared Function readInt64(ByVal buffer() As Byte, ByVal offset As Integer) As Long
@@ -219,6 +236,16 @@ Public Class DataConverter
         buffer(i * 2) = 0
         Return buffer
     End Function
+
+    Public Shared Sub uString2Byte(ByVal buffer() As Byte, ByVal offset As Integer, ByVal str As String)
+        Dim tmpStr() As Char
+        Dim i As Integer
+        tmpStr = str.ToCharArray
+        For i = 0 To tmpStr.Length - 1
+            writeInt16(buffer, offset, AscW(tmpStr(i)))
+            offset += 2
+        Next
+    End Sub
 
     Public Shared Function byte2UString(ByVal buffer() As Byte, ByVal offset As Integer, ByVal length As Integer) As String
         ' Holds length \ 2 characters. A length of 0 or 1 gives an empty array, and an odd final

@@ -23,6 +23,10 @@ Public Class FileData
         Me.offset = filePos
     End Sub
 
+    Sub New(ByVal name As String, ByVal reader As BinaryReader, ByVal filePos As Long, ByVal length As Long)
+        Me.New(reader, filePos, length)
+    End Sub
+
     Public Function getSize() As Long Implements IStreamData.getSize
         Return size
     End Function
@@ -40,6 +44,16 @@ Public Class FileData
         reader.BaseStream.Seek(offset + Me.offset, SeekOrigin.Begin)
         reader.Read(output, 0, DataConverter.uInt2Int(length))
         Return output
+    End Function
+
+    ''' <summary>
+    ''' Reads into buff from buffOfst, clamped to this window; returns the number of bytes read.
+    ''' </summary>
+    Public Function getRealData(ByVal buff() As Byte, ByVal buffOfst As Integer, ByVal fileOfst As Long, ByVal length As Long) As Long Implements IStreamData.getRealData
+        If fileOfst < 0 Or fileOfst >= size Then Return 0
+        If fileOfst + length > size Then length = size - fileOfst
+        reader.BaseStream.Seek(fileOfst + Me.offset, SeekOrigin.Begin)
+        Return reader.Read(buff, buffOfst, CInt(length))
     End Function
 
     Public Sub saveToFile(ByVal writer As BinaryWriter) Implements IStreamData.saveToFile

@@ -2,7 +2,7 @@ Friend Class MRGFile
     Implements IFileHandler
     Public Sub New()
     End Sub
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("MRG File", "*.MRG")
     End Sub
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal [percent] As IProgressionViewer) As IFile Implements IFileHandler.handleData
@@ -44,7 +44,7 @@ Friend Class MBFile
     Implements IFileHandler
     Public Sub New()
     End Sub
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("MB Package File", "*.mb")
     End Sub
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal [percent] As IProgressionViewer) As IFile Implements IFileHandler.handleData
@@ -83,7 +83,7 @@ Friend Class NSAFile
     Implements IFileHandler
     Public Sub New()
     End Sub
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("NSA File", "*.NSA")
     End Sub
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal [percent] As IProgressionViewer) As IFile Implements IFileHandler.handleData
@@ -124,7 +124,7 @@ Friend Class Pack2File
     Implements IFileHandler
     Public Sub New()
     End Sub
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
     End Sub
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal [percent] As IProgressionViewer) As IFile Implements IFileHandler.handleData
         Dim buf(31) As Byte
@@ -169,7 +169,7 @@ Friend Class SKAFile
 
     End Sub
 
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("SKA File", "*.SKA")
     End Sub
 
@@ -213,7 +213,7 @@ Friend Class PAC1File
     Implements IFileHandler
     Public Sub New()
     End Sub
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("PAC package", "*.pac")
     End Sub
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal [percent] As IProgressionViewer) As IFile Implements IFileHandler.handleData
@@ -247,7 +247,7 @@ Friend Class SM4LFile
     Implements IFileHandler
     Public Sub New()
     End Sub
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
     End Sub
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal [percent] As IProgressionViewer) As IFile Implements IFileHandler.handleData
         Dim buf(15) As Byte
@@ -287,30 +287,4 @@ Friend Class SM4LFile
         If pk.itemCount = 0 Then Return Nothing
         Return pk
     End Function
-End Class
-Friend Class PackageFile
-    Implements IPackageFile
-    Private itemList As Collections.ArrayList
-    Private name As String
-    Public Sub New(ByVal name As String)
-        Me.name = name
-        itemList = New Collections.ArrayList
-    End Sub
-    Public Sub add(ByVal item As PackageItem) Implements IPackageFile.add
-        itemList.Add(item)
-    End Sub
-    Public Function item(ByVal index As Integer) As PackageItem Implements IPackageFile.item
-        Return itemList(index)
-    End Function
-    Public Function itemCount() As Integer Implements IPackageFile.itemCount
-        Return itemList.Count
-    End Function
-    Public Function getFileType() As FileType Implements IPackageFile.getFileType
-        Return FileType.Pack
-    End Function
-
-    Public Function getName() As String Implements IPackageFile.getName
-        Return name
-    End Function
-
 End Class

@@ -45,6 +45,16 @@ Friend Class FilteredData
         Return b
     End Function
 
+    ''' <summary>
+    ''' Reads into buff from buffOfst through the filtered read above; returns the number of bytes read.
+    ''' </summary>
+    Public Function getRealData(ByVal buff() As Byte, ByVal buffOfst As Integer, ByVal fileOfst As Long, ByVal length As Long) As Long Implements IStreamData.getRealData
+        If fileOfst < 0 Or fileOfst >= Me.size Then Return 0
+        Dim b() As Byte = getRealData(fileOfst, length)
+        Array.Copy(b, 0, buff, buffOfst, b.Length)
+        Return b.Length
+    End Function
+
     Public Function getPartialData(ByVal offset As Long, ByVal length As Long) As IStreamData Implements IStreamData.getPartialData
         If offset < 0 Then offset = 0
         ' An offset at or past the end gives Nothing, not an empty view.

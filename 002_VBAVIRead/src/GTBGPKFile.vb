@@ -2,7 +2,7 @@ Friend Class GTBGPKFile
     Implements IFileHandler
 #Region "IFileHandler Members"
 
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("Graphic Table", "*.GTB")
     End Sub
 

@@ -102,7 +102,7 @@ Friend Class MPGFile
 
     End Sub
 
-    Public Sub addFilter(ByVal mfd As MyFileDialog) Implements IFileHandler.addFilter
+    Public Sub addFilter(ByVal mfd As IFileBrowser) Implements IFileHandler.addFilter
         mfd.addFilter("MPEG-1 System Stream", "*.MPG")
     End Sub
 

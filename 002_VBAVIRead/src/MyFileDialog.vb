@@ -3,6 +3,7 @@
 ''' the defaults differ for save and open.
 ''' </summary>
 Public Class MyFileDialog
+    Implements IFileBrowser
     Private isSave As Boolean
     Private initDir As String
     Private filterList As ArrayList
@@ -11,6 +12,9 @@ Public Class MyFileDialog
     Public FileName As String
     Public filenames() As String
     Public Multiselect As Boolean
+    Public othName As String
+    ' The registry place (program key, value name) that keeps the last path; Nothing for none.
+    Private regProgram, regValue As String
     Public Sub New(ByVal saveDialog As Boolean)
         isSave = saveDialog
         initDir = "."
@@ -29,11 +33,16 @@ Public Class MyFileDialog
             CreatePrompt = False
         End If
     End Sub
+    Public Sub New(ByVal saveDialog As Boolean, ByVal company As String, ByVal program As String, ByVal key As String)
+        Me.New(saveDialog)
+        regProgram = program
+        regValue = key
+    End Sub
     ''' <summary>
     ''' An extension already added is ignored. String.Equals compares case-sensitively, so "*.AVI"
     ''' and "*.avi" both stay.
     ''' </summary>
-    Public Sub addFilter(ByVal name As String, ByVal extension As String)
+    Public Sub addFilter(ByVal name As String, ByVal extension As String) Implements IFileBrowser.addFilter
         If filterList.Count > 0 Then
             Dim i As Integer
             For i = 0 To filterList.Count - 1
@@ -80,6 +89,12 @@ Public Class MyFileDialog
         End If
         ' "All Files" is always the last entry, even when no filters were added.
         filter = filter + "All Files (*.*)|*.*"
+        If regValue IsNot Nothing Then
+            Try
+                InitialDirectory = Path.GetDirectoryName(CStr(MyRegistry.getProgramKey(regProgram).GetValue(regValue, "")))
+            Catch ex As Exception
+            End Try
+        End If
         If isSave Then
             Dim saveDlg As New SaveFileDialog()
 
@@ -107,6 +122,12 @@ Public Class MyFileDialog
             showDialog = openDlg.ShowDialog(owner)
             FileName = openDlg.FileName
             filenames = CType(openDlg.FileNames.Clone(), String())
+        End If
+        If regValue IsNot Nothing And showDialog = DialogResult.OK Then
+            Try
+                MyRegistry.getProgramKey(regProgram).SetValue(regValue, FileName)
+            Catch ex As Exception
+            End Try
         End If
     End Function
 End Class

@@ -86,13 +86,13 @@ Public Class RIFFLIST
             ' read chunk data
 
             If RIFFavih.isThisChunk(buffer, 0) Then
-                dataList.Add(New RIFFavih(percent, reader, _
+                dataList.Add(New RIFFavih(percent, DataConverter.byte2String(buffer, 0, 4), reader, _
                                           DataConverter.readInt32(buffer, 4)))
             ElseIf isThisChunk(buffer, 0) Then
                 dataList.Add(New RIFFLIST(percent, reader, _
                                           DataConverter.readInt32(buffer, 4), fileHandle))
             ElseIf RIFFstrh.isThisChunk(buffer, 0) Then
-                dataList.Add(New RIFFstrh(percent, reader, _
+                dataList.Add(New RIFFstrh(percent, DataConverter.byte2String(buffer, 0, 4), reader, _
                                           DataConverter.readInt32(buffer, 4)))
             ElseIf DropFrame.isDropChunk(buffer, 0) Then
                 dataList.Add(New DropFrame(percent, reader, _
@@ -116,7 +116,7 @@ Public Class RIFFLIST
                     dataList.Add(New RIFFstrfauds(percent, reader, _
                                                 DataConverter.readInt32(buffer, 4)))
                 Else
-                    dataList.Add(New RIFFstrfvids(percent, reader, _
+                    dataList.Add(New RIFFstrfvids(percent, DataConverter.byte2String(buffer, 0, 4), reader, _
                                                 DataConverter.readInt32(buffer, 4)))
                 End If
             ElseIf RIFF00wb.isThisChunk(buffer, 0) Then

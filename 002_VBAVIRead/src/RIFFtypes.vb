@@ -45,7 +45,7 @@ Public Class RIFF00wb
         Me.data = data
         Me.stmNum = stmNum
         chkType = stmNum.ToString("00") + "wb"
-        indexType = IDX1Constant.AVIIF_KEYFRAME
+        indexType = VFW32.AVIIF_KEYFRAME
     End Sub
     Public Sub New(ByVal percent As IProgressionViewer, ByVal reader As System.IO.BinaryReader, ByVal chType As String, ByVal length As Integer)
         Me.New()
@@ -103,7 +103,7 @@ Public Class RIFF00wb
     Public Function isThisIndex(ByVal ix01 As IX01Data, ByVal baseOffset As Long) As Boolean Implements IAVIStreamFrame.isThisIndex
         If ix01.getLength = data.getSize And ix01.offset + baseOffset = CType(data, FileData).offset Then
             If ix01.isKeyFrame() Then
-                idxType = IDX1Constant.AVIIF_KEYFRAME
+                idxType = VFW32.AVIIF_KEYFRAME
             Else
                 idxType = 0
             End If
@@ -225,7 +225,7 @@ Public Class RIFF00pc
     Public Function isThisIndex(ByVal ix01 As IX01Data, ByVal baseOffset As Long) As Boolean Implements IAVIStreamFrame.isThisIndex
         If ix01.getLength = data.getSize And ix01.offset + baseOffset = CType(data, FileData).offset Then
             If ix01.isKeyFrame() Then
-                idxType = IDX1Constant.AVIIF_KEYFRAME
+                idxType = VFW32.AVIIF_KEYFRAME
             Else
                 idxType = 0
             End If
