@@ -5,4 +5,5 @@ Public Class MainWindowTests
         Dim msgs = TestFiles.answerDialogs(Sub() TestFiles.window().testFile(f))
         Assert.Contains(msgs, Function(m) m.Contains("File format not supported"))
     End Sub
+
 End Class
