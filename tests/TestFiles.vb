@@ -28,23 +28,23 @@ Public Module TestFiles
     Public Function window() As BaseForm
         If mainWindow Is Nothing OrElse mainWindow.IsDisposed Then
             mainWindow = New BaseForm()
-            AVIRead.percent = mainWindow
             mainWindow.Show()
         End If
+        AVIRead.percent = mainWindow
         Return mainWindow
     End Function
 
     ''' <summary>
     ''' Runs the action; each modal dialog it opens is answered with the given result (Cancel by
-    ''' default) and its title and text are returned.
+    ''' default) and its title and text are returned. A file dialog is given the files.
     ''' </summary>
-    Public Function answerDialogs(ByVal action As Action, Optional ByVal answer As DialogResult = DialogResult.Cancel) As List(Of String)
+    Public Function answerDialogs(ByVal action As Action, Optional ByVal answer As DialogResult = DialogResult.Cancel, Optional ByVal files() As String = Nothing) As List(Of String)
         Dim seen As New List(Of String)
         Dim t As New Timer()
         t.Interval = 100
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms
-                                   If f.Modal Then
+                                   If f.Modal AndAlso f.Visible Then
                                        Dim text As String = f.Text
                                        For Each c As Control In f.Controls
                                            text &= " " & c.Text
@@ -52,6 +52,15 @@ Public Module TestFiles
                                        Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                        If fld IsNot Nothing Then text &= " " & CStr(fld.GetValue(f))
                                        seen.Add(text)
+                                       Dim owner = f.GetType().GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                       If files IsNot Nothing AndAlso owner IsNot Nothing AndAlso TypeOf owner.GetValue(f) Is FileDialog Then
+                                           ' Types the names into the dialog and presses its Open/Save button.
+                                           Dim fd As FileDialog = owner.GetValue(f)
+                                           Dim flags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                                           CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(fd), Control).Text = If(files.Length = 1, files(0), String.Join(" ", files.Select(Function(n) ChrW(34) & n & ChrW(34))))
+                                           CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(fd), Button).PerformClick()
+                                           Exit For
+                                       End If
                                        f.DialogResult = answer
                                        Exit For
                                    End If
@@ -121,5 +130,21 @@ Public Module TestFiles
         Dim body = chunk("LIST", hdrl.ToArray(), "hdrl").Concat(chunk("LIST", info.ToArray(), "INFO")) _
             .Concat(chunk("LIST", movi.ToArray(), "movi")).Concat(chunk("idx1", CType(iw.BaseStream, MemoryStream).ToArray()))
         Return chunk("RIFF", body.ToArray(), "AVI ")
+    End Function
+
+    ''' <summary>Calls a window's own (private) handler, as its menu item or button does.</summary>
+    Public Sub click(ByVal target As Object, ByVal handler As String)
+        target.GetType().GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).Invoke(target, New Object() {Nothing, EventArgs.Empty})
+    End Sub
+
+    Public Function field(ByVal target As Object, ByVal name As String) As Object
+        Return target.GetType().GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(target)
+    End Function
+
+    ''' <summary>Opens the file as BaseForm.testFile does; returns the new child window (or Nothing) and the dialogs' texts.</summary>
+    Public Function openFile(ByVal f As String, Optional ByRef msgs As List(Of String) = Nothing) As Form
+        Dim before As New List(Of Form)(window().MdiChildren)
+        msgs = answerDialogs(Sub() window().testFile(f), DialogResult.OK)
+        Return window().MdiChildren.FirstOrDefault(Function(c) Not before.Contains(c))
     End Function
 End Module

@@ -50,9 +50,9 @@ Public Class MultiAud
         dlg.CheckFileExists = False
         If dlg.showDialog(Me) = Windows.Forms.DialogResult.OK Then
             Dim s As String = dlg.FileName
-            ' Keeps only the folder of the chosen path, including the trailing backslash. For
+            ' Keeps only the folder of the chosen path, including the trailing separator. For
             ' "a\b.wav" the prefix is "a\". Each track is written as its name plus ".wav".
-            s = s.Substring(0, s.LastIndexOf("\") + 1)
+            s = s.Substring(0, s.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
             Dim iend As Int32 = pf.itemCount
             For i As Int32 = 0 To iend - 1
                 ai = pf.item(i)

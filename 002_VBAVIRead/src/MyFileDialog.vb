@@ -115,6 +115,7 @@ Public Class MyFileDialog
 
             openDlg.CheckFileExists = CheckFileExists
             openDlg.CheckPathExists = CheckPathExists
+            openDlg.Multiselect = Multiselect
             openDlg.InitialDirectory = initDir
             openDlg.FileName = FileName
             openDlg.Filter = filter
