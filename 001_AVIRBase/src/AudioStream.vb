@@ -67,6 +67,9 @@ Public Class AudioStream
         Dim sample As Long
         Dim outData() As Byte
         Dim sampleInt32 As Integer
+        ' The chunks hold the data from before the filters, so they are read in the first filter's
+        ' source format.
+        Dim format As WAVEFORMATEX = If(filterList.Count = 0, Me.format, DirectCast(filterList.Item(0), IAudioFilter).getSourceFormat)
 
         If (isDecodable() = True) Then
             'Searching raw data
@@ -80,12 +83,12 @@ Public Class AudioStream
             accSize = 0
             'Binary search
             m = 0 : tmp = 0
-            ' After the loop tmp2 is the last index whose start offset is below byteStart, or -1
+            ' After the loop tmp2 is the last index whose start offset is not above byteStart, or -1
             ' when there is none.
             tmp2 = dataOfst.Length - 1
             While (m <= tmp2)
                 i = (m + tmp2) \ 2
-                If (dataOfst(i) < byteStart) Then
+                If (dataOfst(i) <= byteStart) Then
                     m = i + 1
                 Else
                     tmp2 = i - 1
@@ -164,7 +167,7 @@ Public Class AudioStream
     End Function
 
     Public Function getAudioSize() As Long
-        Return (getDataSize() / format.nBlockAlign)
+        Return (getFilteredDataSize() / format.nBlockAlign)
     End Function
 
     Private Function getDataSize() As Long
@@ -185,6 +188,10 @@ Public Class AudioStream
     End Function
 
     Public Sub initFilters()
+        Dim filter As IAudioFilter
+        For Each filter In filterList
+            filter.start()
+        Next
     End Sub
 
     ''' <summary>
@@ -324,7 +331,7 @@ Public Class AudioStream
         If (format.wFormatTag = &H2000) Then
             ' AC-3 frames per second is taken as average bytes per second over one chunk's size,
             ' e.g. 48000 / 1536 = 31.25.
-            If (dataList.Item(1) Is Nothing) Then
+            If (dataList.Count < 2) Then
                 'The worst case
                 'Assume: all audio frame are similar in sizes
                 ac3fSize = format.nAvgBytesPerSec / DirectCast(dataList.Item(0), IStreamData).getSize

@@ -27,7 +27,7 @@ Public Class IntegrationFilter
     End Sub
 
     Public Function getName() As String Implements IAudioFilter.getName
-        Return "Diffiential Filter"
+        Return "Integration Filter"
     End Function
 
     Public Function getDescription() As String Implements IAudioFilter.getDescription

@@ -99,7 +99,7 @@ Public Class M2VFile
         Else
             For i = 0 To 7
                 For j = 0 To 7
-                    intraQ(i)(j) = defIntraQ(i)(j)
+                    intraQ(i)(j) = defIntraQ(j)(i)
                 Next
             Next
         End If

@@ -107,9 +107,9 @@ Public Class DynamicRangeFilter
     End Sub
 
     Private Sub addData(ByVal value As Integer)
-        ' A positive sample above the current peak replaces it at once, without a rescan.
-        If value > Me.maxValue Then
-            Me.maxValue = value
+        ' A sample whose magnitude is above the current peak replaces it at once, without a rescan.
+        If Math.Abs(CLng(value)) > Me.maxValue Then
+            Me.maxValue = Math.Abs(CLng(value))
             Me.maxAddress = bufferPtr
             If maxValue > threshold Then overThreshold = True
             dataBuffer(bufferPtr) = value
@@ -266,8 +266,8 @@ Public Class DynamicRangeControlFilter
     End Sub
 
     Private Sub addData(ByVal value As Integer)
-        If value > Me.maxValue Then
-            Me.maxValue = value
+        If Math.Abs(CLng(value)) > Me.maxValue Then
+            Me.maxValue = Math.Abs(CLng(value))
             Me.maxAddress = bufferPtr
             If maxValue > threshold Then overThreshold = True
             dataBuffer(bufferPtr) = value

@@ -167,7 +167,7 @@ Public Class WAVControl
         End If
 
         While channel < format.nChannels
-            data = audio.getData(0, hsbPosition.Value, hsbPosition.Value + CInt(hsbPosition.LargeChange))
+            data = audio.getData(channel, hsbPosition.Value, hsbPosition.Value + CInt(hsbPosition.LargeChange))
             ' Bands share the height above the scale strip. With a 300-pixel box and 2 channels,
             ' (300 - 20) / 2 = 140, so the centre lines sit at y = 70 and y = 210.
             iPerChannel = (pbMain.Height - scaleheight) / format.nChannels
