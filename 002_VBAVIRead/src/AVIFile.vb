@@ -949,7 +949,7 @@ Public Class AVIFile
                         ' Sentinel: sourceFrame + frameDelay sums to Integer.MaxValue, and the i
                         ' -= 1 keeps i at Script.Count.
                         scriptRev = New AVIScript : scriptRev.sourceFrame = Integer.MaxValue - frameDelay
-                        scriptRev.outputFrame = 0 : scriptRev.sequence = "1"
+                        scriptRev.outputFrame = Integer.MaxValue : scriptRev.sequence = "1"
                         i -= 1
                     End If
                     i += 1 : curSize = 0

@@ -457,7 +457,7 @@ Public Class AVIFileNew
 
     removeDrop(percent, 0, getTotalVideoFrame)
     If (scriptFile.getLastOutputFrame > getTotalVideoFrame) Then
-    Else
+      Throw New Exception("Error in script content, Source frame = " & (scriptFile.getLastSourceFrame() / 2).ToString("0.0"))
     End If
 
   End Sub
