@@ -36,9 +36,10 @@ Public Module TestFiles
 
     ''' <summary>
     ''' Runs the action; each modal dialog it opens is answered with the given result (Cancel by
-    ''' default) and its title and text are returned.
+    ''' default) and its title and text are returned. A fill action, if given, sees each dialog
+    ''' first (to set its fields or press its own button, see saveAs).
     ''' </summary>
-    Public Function answerDialogs(ByVal action As Action, Optional ByVal answer As DialogResult = DialogResult.Cancel) As List(Of String)
+    Public Function answerDialogs(ByVal action As Action, Optional ByVal answer As DialogResult = DialogResult.Cancel, Optional ByVal fill As Action(Of Form) = Nothing) As List(Of String)
         Dim seen As New List(Of String)
         Dim t As New Timer()
         t.Interval = 100
@@ -52,7 +53,8 @@ Public Module TestFiles
                                        Dim fld = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                                        If fld IsNot Nothing Then text &= " " & CStr(fld.GetValue(f))
                                        seen.Add(text)
-                                       f.DialogResult = answer
+                                       If fill IsNot Nothing Then fill(f)
+                                       If f.DialogResult = DialogResult.None Then f.DialogResult = answer
                                        Exit For
                                    End If
                                Next
@@ -65,6 +67,17 @@ Public Module TestFiles
             t.Dispose()
         End Try
         Return seen
+    End Function
+
+    ''' <summary>
+    ''' A fill action for answerDialogs that types the path into an open or save file dialog and
+    ''' presses its Open/Save button.
+    ''' </summary>
+    Public Function saveTo(ByVal path As String) As Action(Of Form)
+        Return Sub(d)
+                   Dim box = d.Controls.OfType(Of ComboBox)().FirstOrDefault(Function(c) c.GetType() Is GetType(ComboBox) AndAlso c.DropDownStyle = ComboBoxStyle.DropDown)
+                   If box IsNot Nothing Then box.Text = path : CType(d.AcceptButton, Button).PerformClick()
+               End Sub
     End Function
 
     ''' <summary>A RIFF chunk (or, with a list type, a LIST/RIFF chunk) with its pad byte.</summary>

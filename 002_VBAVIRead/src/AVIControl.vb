@@ -103,6 +103,8 @@ Public Class AVIControl
     Private barWidth As Integer
     Private Sub AVIControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If toClose Then
+            ' The failed load left the form disabled (toDisable), and a disabled form is not closed.
+            Enabled = True
             Close()
             Exit Sub
         End If

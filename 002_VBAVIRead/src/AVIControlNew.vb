@@ -152,6 +152,8 @@ Public Class AVIControlNew
 
     Private Sub AVIControl_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If toClose Then
+            ' The failed load left the form disabled (toDisable), and a disabled form is not closed.
+            Enabled = True
             Close()
         Else
             ' The title shows only the part after the last backslash.
@@ -805,7 +807,7 @@ Public Class AVIControlNew
         End If
         ' The decoder is closed only once closing is certain, because a cancelled close keeps the
         ' window in use.
-        If Not e.Cancel Then
+        If Not e.Cancel And vDecoder IsNot Nothing Then
             vDecoder.close()
         End If
     End Sub

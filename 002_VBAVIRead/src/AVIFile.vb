@@ -507,8 +507,8 @@ Public Class AVIFile
     '/////////////////////////////////////////////////////////////////////////////////////////////////
 
     Public Sub changeVideoFrameRate(ByVal rate As Integer, ByVal scale As Integer)
-        ' Non-positive values leave the headers untouched. Only vids stream headers change, and
-        ' changed is not set.
+        ' Non-positive values leave the headers untouched. Only vids stream headers and avih's
+        ' frame duration change, and changed is not set.
         If rate <= 0 Or scale <= 0 Then Exit Sub
         Dim hdrl As RIFFLIST, strl As RIFFLIST, strh As RIFFstrh
         Dim i As Integer
@@ -521,6 +521,7 @@ Public Class AVIFile
                     If DataConverter.byte2String(strh.strType, 0, 4) = "vids" Then
                         strh.dwRate = rate
                         strh.dwScale = scale
+                        CType(findChunk("avih"), RIFFavih).dwMicroSecPerFrame = CInt(scale / rate * 1000000)
                     End If
                 End If
             End If

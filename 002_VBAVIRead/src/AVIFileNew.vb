@@ -224,7 +224,7 @@ Public Class AVIFileNew
 
         ElseIf DataConverter.byte2String(strcType.strType, 0, 4) = "auds" Then
           Dim aud As ArrayList = New ArrayList
-          Dim audioName As String
+          Dim audioName As String = Nothing
           Dim b As Long = 2
           While b < streamList(a).dataList.Count
             Dim listData As IRIFFFormat = CType(streamList(a).dataList(b), IRIFFFormat)
@@ -788,7 +788,7 @@ Public Class AVIFileNew
   ''' </summary>
   ''' 
   Public Sub insertDrop(ByVal frameNumber As Integer)
-    video.VideoFrames.Insert(frameNumber + 1, New DropFrame)
+    video.VideoFrames.Insert(frameNumber + 1, New AVIDropFrame)
   End Sub
 
   ''' -----------------------------------------------------------------------------

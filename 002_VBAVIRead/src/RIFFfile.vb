@@ -93,7 +93,7 @@ Public MustInherit Class RIFFFile
         If node.Parent.Text = "LIST(movi)" Then
             Dim list As RIFFLIST = CType(getRootChunk(rootNode, node).findChunk("movi"), RIFFLIST)
             'now we should only give little data...
-            If node.Index < 5 Then
+            If node.Index < 5 Or list.dataList.Count <= 10 Then
                 Return CType(list.dataList(node.Index), IRIFFFormat).ToString
             ElseIf node.Index = 5 Then 'dots
                 Return list.ToString
@@ -121,7 +121,7 @@ Public MustInherit Class RIFFFile
         Else
             Dim rif As RIFFLIST = CType(findFormat(rootNode, node.Parent), RIFFLIST)
             If DataConverter.byte2String(rif.subType, 0, 4) = "movi" Then
-                If node.Index < 5 Then
+                If node.Index < 5 Or rif.dataList.Count <= 10 Then
                     Return CType(rif.dataList(node.Index), IRIFFFormat)
                 Else
                     Return CType(rif.dataList((rif.dataList.Count - 11) + node.Index), IRIFFFormat)

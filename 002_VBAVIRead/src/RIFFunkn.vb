@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Chunk of a type not otherwise handled. Only its tag, length and payload position are kept,
-''' and saveChunk re-reads the payload from the reader. That reader must therefore still be open
-''' on the same file when saving.
+''' and saveChunk re-reads the payload from the reader it was read from, also when a file built
+''' from streams saves it. That reader must therefore still be open when saving.
 ''' </summary>
 Public Class RIFFunkn
     Implements IRIFFFormat
@@ -11,6 +11,7 @@ Public Class RIFFunkn
     Private length As Integer
 
     Private filePos As Long
+    Private source As System.IO.BinaryReader
 
     Public Sub New()
     End Sub
@@ -31,6 +32,7 @@ Public Class RIFFunkn
         ' The recorded position is where the payload starts, just after the 8-byte chunk
         ' header.
         filePos = reader.BaseStream.Position
+        source = reader
 
         Dim buffer As Byte() = New Byte(length) {}
         ' These bytes are read only to move past the payload and its pad byte. The buffer has
@@ -48,10 +50,10 @@ Public Class RIFFunkn
 
         ' This moves the reader. Anything relying on the reader's position must restore it
         ' after saving.
-        reader.BaseStream.Seek(filePos, IO.SeekOrigin.Begin)
+        source.BaseStream.Seek(filePos, IO.SeekOrigin.Begin)
         copyBytes(riffType, 0, buffer, 0, 4)
         writeInt32(buffer, 4, length)
-        reader.Read(buffer, 8, length)
+        source.Read(buffer, 8, length)
 
         If (getSize() And 1) <> 0 Then buffer(buffer.Length - 1) = 0
         writer.Write(buffer, 0, buffer.Length)

@@ -14,7 +14,7 @@ Public Class frmInfoChunk
         Me.infoList = New RIFFLIST("INFO")
         If Not infoList Is Nothing Then
             While i < infoList.dataList.Count
-                Me.infoList.dataList.Add(New RIFFINFO(CType(infoList.dataList(i), RIFFINFO)))
+                Me.infoList.dataList.Add(If(TypeOf infoList.dataList(i) Is RIFFINFO, New RIFFINFO(CType(infoList.dataList(i), RIFFINFO)), infoList.dataList(i)))
                 i = i + 1
             End While
         End If
@@ -88,7 +88,7 @@ Public Class frmInfoChunk
             If DataConverter.byte2String(temp.getSubType(), 0, 4) <> "INFO" Then Throw New Exception("Unknown Clip Board Format")
             Me.infoList = New RIFFLIST("INFO")
             While i < temp.dataList.Count
-                Me.infoList.dataList.Add(New RIFFINFO(CType(temp.dataList(i), RIFFINFO)))
+                Me.infoList.dataList.Add(If(TypeOf temp.dataList(i) Is RIFFINFO, New RIFFINFO(CType(temp.dataList(i), RIFFINFO)), temp.dataList(i)))
                 i = i + 1
             End While
             ' The reset stops the old field's text from being written into the pasted list. The
