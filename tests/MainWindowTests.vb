@@ -52,7 +52,7 @@ Public Class MainWindowTests
     Public Sub OpenDialogOpensEveryChosenFileAndReportsFailures()
         Dim files() As String = {TestFiles.write("a.wav", wav()), TestFiles.write("none.bin", New Byte(15) {}), TestFiles.write("bad.dts", dts(4))}
         Dim before As Integer = TestFiles.window().MdiChildren.Length
-        Dim msgs = TestFiles.answerDialogs(Sub() TestFiles.click(TestFiles.window(), "mnuOpen_Click"), DialogResult.OK, files)
+        Dim msgs = TestFiles.answerDialogs(Sub() TestFiles.click(TestFiles.window(), "mnuOpen_Click"), DialogResult.OK, TestFiles.saveTo(String.Join(" ", files.Select(Function(n) ChrW(34) & n & ChrW(34)))))
         Assert.Equal(before + 1, TestFiles.window().MdiChildren.Length)
         Assert.Contains(msgs, Function(m) m.Contains("File format not supported (" & files(1) & ")"))
         Assert.Contains(msgs, Function(m) m.Contains("Error in parsing the data"))
@@ -94,7 +94,7 @@ Public Class MainWindowTests
         TestFiles.click(frm, "btnOpen_Click")
         Assert.Equal(before + 1, TestFiles.window().MdiChildren.Length)
         Dim target As String = Path.Combine(Path.GetDirectoryName(TestFiles.write("m.txt", New Byte() {})), "chosen.wav")
-        TestFiles.answerDialogs(Sub() frm.saveAll(), DialogResult.OK, {target})
+        TestFiles.answerDialogs(Sub() frm.saveAll(), DialogResult.OK, TestFiles.saveTo(target))
         Dim saved As String = Path.Combine(Path.GetDirectoryName(target), "Audio001.wav")
         Assert.True(File.Exists(saved))
         Assert.True(New FileInfo(saved).Length > 16384)
@@ -110,12 +110,12 @@ Public Class MainWindowTests
         Assert.Equal("480", frm.txtHeight.Text)
         Assert.StartsWith("08 16 19 22 26 27 29 34", frm.txtIntraQuant.Text)
         Dim target As String = Path.Combine(Path.GetDirectoryName(TestFiles.write("q.txt", New Byte() {})), "q.matrix")
-        TestFiles.answerDialogs(Sub() TestFiles.click(frm, "btnSave_Click"), DialogResult.OK, {target})
+        TestFiles.answerDialogs(Sub() TestFiles.click(frm, "btnSave_Click"), DialogResult.OK, TestFiles.saveTo(target))
         Dim saved() As Byte = File.ReadAllBytes(target)
         Assert.Equal(128, saved.Length)
         Assert.Equal(New Byte() {8, 16, 19, 22}, saved.Take(4).ToArray())
         frm.txtIntraMul.Text = "2" : frm.txtIntraAdd.Text = "0" : frm.txtInterMul.Text = "1" : frm.txtInterAdd.Text = "1"
-        TestFiles.answerDialogs(Sub() TestFiles.click(frm, "btnSaveFormula_Click"), DialogResult.OK, {target & "2"})
+        TestFiles.answerDialogs(Sub() TestFiles.click(frm, "btnSaveFormula_Click"), DialogResult.OK, TestFiles.saveTo(target & "2"))
         saved = File.ReadAllBytes(target & "2")
         Assert.Equal(New Byte() {8, 32, 38}, saved.Take(3).ToArray())
         Assert.Equal(17, saved(64))
