@@ -23,18 +23,26 @@ Public Class ScriptTests
     Public Sub InsertDrop120()
         Dim avi As New AVIFileNew(tenFrames("i120.avi"), TestFiles.window())
         avi.insertDrop120(TestFiles.window(), 0, New ASCFile(script("i120.asc", twoLines)))
-        Assert.Equal("FDDDFDDDFDDDFDDDFDDDDFDDDDFDDDDFDDDDFDDDDFDDDD 120000/1001", layout(avi.getVideoStream(0)))
+        Dim old As New AVIFile(tenFrames("i120old.avi"), TestFiles.window())
+        old.insertDrop120(TestFiles.window(), 0, New ASCFile(script("i120old.asc", twoLines)))
+        For Each v As VideoStream In {avi.getVideoStream(0), old.getVideoStream(0)}
+            Assert.Equal("FDDDFDDDFDDDFDDDFDDDDFDDDDFDDDDFDDDDFDDDDFDDDD 120000/1001", layout(v))
+        Next
     End Sub
 
     <Fact>
     Public Sub InsertDrop60()
         Dim avi As New AVIFileNew(tenFrames("i60.avi"), TestFiles.window())
         avi.insertDrop60(TestFiles.window(), 0, New ASCFile(script("i60.asc", twoLines)))
-        Assert.Equal("FDFDFDFDFDFDDFDFDDFDFDD 60000/1001", layout(avi.getVideoStream(0)))
-        ' The old viewer's file applies the last (here the only) line too.
         Dim old As New AVIFile(tenFrames("i60old.avi"), TestFiles.window())
-        old.insertDrop60(TestFiles.window(), 0, New ASCFile(script("i60old.asc", twoLines(0))))
-        Assert.True(old.getVideoStream(0).VideoFrames.Count > 10)
+        old.insertDrop60(TestFiles.window(), 0, New ASCFile(script("i60old.asc", twoLines)))
+        For Each v As VideoStream In {avi.getVideoStream(0), old.getVideoStream(0)}
+            Assert.Equal("FDFDFDFDFDFDDFDFDDFDFDD 60000/1001", layout(v))
+        Next
+        ' The old viewer's file applies the last (here the only) line too.
+        old = New AVIFile(tenFrames("i60one.avi"), TestFiles.window())
+        old.insertDrop60(TestFiles.window(), 0, New ASCFile(script("i60one.asc", twoLines(0))))
+        Assert.Equal(20, old.getVideoStream(0).VideoFrames.Count)
     End Sub
 
     <Fact>

@@ -862,9 +862,9 @@ Public Class AVIFile
                     End If
                 Else
                     ' Frames between entries get curSize drops; the frame just before the next
-                    ' entry instead pads until k passes that entry's doubled source frame.
+                    ' entry instead pads until k reaches that entry's doubled source frame.
                     If rev.getFrameNumber = (scriptRev.outputFrame + frameDelay - 1) And rev.getFrameNumber <> 0 Then
-                        While k <= scriptRev.sourceFrame * 2
+                        While k < scriptRev.sourceFrame * 2 + frameDelay
                             frameList.Add(New DropFrame) : k += 1 : curChunk += 1
                         End While
                     Else
@@ -982,7 +982,7 @@ Public Class AVIFile
                         k += 1 ' retain the following dropFrames
                     End While
                 End If
-                curSize += 1 : k += 1
+                k += 1
             End If
 
             If j >= film.dataList.Count Then
