@@ -6,7 +6,7 @@ Class ARC2File
     End Sub
 
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal percent As IProgressionViewer) As IFile Implements IFileHandler.handleData
-        Dim buff(31) As Byte, offset As Long, entrycnt, namelen As Integer
+        Dim buff(254) As Byte, offset As Long, entrycnt, namelen As Integer
         offset = 8
         data.getRealData(buff, 0, 0, 8)
         If Not DataConverter.readInt32(buff, 0) = &H32435241 Then Return Nothing

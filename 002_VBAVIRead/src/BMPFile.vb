@@ -31,50 +31,52 @@ Class BMPFile
         Dim img As BitmapData
         If bit = 32 Then
             img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb)
-            Dim b((width * height * 4) - 1) As Byte
-            data.getRealData(b, 0, offset, b.Length)
-            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            copyRows(data, offset, img, width * 4)
             p.UnlockBits(img)
-            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipY)
         ElseIf bit = 24 Then
             img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format24bppRgb)
-            Dim b((width * height * 3) - 1) As Byte
-            data.getRealData(b, 0, offset, b.Length)
-            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            copyRows(data, offset, img, width * 3)
             p.UnlockBits(img)
-            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipY)
         ElseIf bit = 16 Then
             img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format16bppRgb565)
-            Dim b((width * height * 2) - 1) As Byte
-            data.getRealData(b, 0, offset, b.Length)
-            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            copyRows(data, offset, img, width * 2)
             p.UnlockBits(img)
-            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipY)
         ElseIf bit = 8 Then
             p = New Bitmap(width, height, PixelFormat.Format8bppIndexed)
             img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format8bppIndexed)
-            Dim b() As Byte = New Byte(width * height - 1) {}
-            data.getRealData(b, 0, offset, b.Length)
-            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            copyRows(data, offset, img, width)
             p.UnlockBits(img)
-            b = New Byte(1023) {}
+            Dim b() As Byte = New Byte(1023) {}
             data.getRealData(b, 0, 54, 1024)
             Dim x As Integer = 256
             Dim pal As ColorPalette = p.Palette
             While x > 0
                 x -= 1
-                pal.Entries(x) = Color.FromArgb(b(x * 4), b(x * 4 + 1), b(x * 4 + 2))
+                pal.Entries(x) = Color.FromArgb(b(x * 4 + 2), b(x * 4 + 1), b(x * 4))
             End While
             p.Palette = pal
-            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipY)
         ElseIf bit = 4 Then
             img = p.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.WriteOnly, PixelFormat.Format4bppIndexed)
-            Dim b(width * height \ 2 - 1) As Byte
-            data.getRealData(b, 0, offset, b.Length)
-            Marshal.Copy(b, 0, img.Scan0, b.Length)
+            copyRows(data, offset, img, (width + 1) \ 2)
             p.UnlockBits(img)
-            p.RotateFlip(RotateFlipType.RotateNoneFlipX)
+            p.RotateFlip(RotateFlipType.RotateNoneFlipY)
         End If
         Return New ImageFile(name, p)
     End Function
+
+    ''' <summary>
+    ''' Copies the rows as stored, bottom-up and each padded to 4 bytes, into the locked rows, which
+    ''' have the bitmap's own stride.
+    ''' </summary>
+    Private Sub copyRows(ByVal data As IStreamData, ByVal offset As Integer, ByVal img As BitmapData, ByVal rowBytes As Integer)
+        Dim b(rowBytes - 1) As Byte
+        For y As Integer = 0 To img.Height - 1
+            data.getRealData(b, 0, offset + CLng(y) * (((rowBytes + 3) \ 4) * 4), rowBytes)
+            Marshal.Copy(b, 0, New IntPtr(img.Scan0.ToInt64 + CLng(y) * img.Stride), rowBytes)
+        Next
+    End Sub
 End Class

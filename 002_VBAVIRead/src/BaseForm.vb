@@ -41,6 +41,11 @@ Public Class BaseForm
     ''' AVIControlNew.
     ''' </summary>
     Private oldType As Boolean
+    ''' <summary>
+    ''' Package and image handlers that testStream tries in this order, after the formats it checks
+    ''' itself and before the last-resort SaisyuuPack; each also adds its filter to the Open dialog.
+    ''' </summary>
+    Private Shared ReadOnly handlers() As IFileHandler = {New MRGFile, New MBFile, New NSAFile, New Pack2File, New SKAFile, New PAC1File, New SM4LFile, New ARC2File, New BMPFile, New BNDFile, New FJSYSFile, New FPKFile, New GTBGPKFile, New KCAPFile, New LACFile, New _1AWFFile}
 
     Public Sub New()
         MyBase.New()
@@ -136,6 +141,9 @@ Public Class BaseForm
         mdfile.addFilter("DTS File", "*.DTS")
         mdfile.addFilter("CRI ADX File", "*.ADX")
         mdfile.addFilter("AFS File", "*.AFS")
+        For Each hnd As IFileHandler In handlers
+            hnd.addFilter(mdfile)
+        Next
         ' Prefills the dialog with the last path from the registry; any failure just leaves it
         ' empty.
         Try
@@ -244,6 +252,21 @@ Public Class BaseForm
                 frm.MdiParent = Me
                 frm.Show()
             Else
+                ' A handler returns Nothing for data that is not its format.
+                For Each hnd As IFileHandler In handlers
+                    Dim fl As IFile = hnd.handleData(fname, data, Me)
+                    If fl IsNot Nothing Then
+                        AVIRead.percent.close()
+                        If fl.getFileType = FileType.Image Then
+                            showImage(CType(fl, ImageFile).getImage)
+                        Else
+                            Dim frm As New PackageControl(fname, CType(fl, IPackageFile), Me)
+                            frm.MdiParent = Me
+                            frm.Show()
+                        End If
+                        Return False
+                    End If
+                Next
                 ' Last resort: the data counts as a package only if at least one item is found in
                 ' it; otherwise the format is reported as unsupported.
                 Dim chk As New SaisyuuPack(data, Me)

@@ -96,7 +96,7 @@ Friend Class NSAFile
         count = DataConverter.readMInt16(buf, 0)
         If count <= 0 Then Return Nothing
         stmSize = DataConverter.readMInt32(buf, 2)
-        If stmSize <= 0 Then Return Nothing
+        If stmSize <= 0 Or stmSize > data.getSize Then Return Nothing
 
         Dim bufPos As Long = 6
         preSize = 0

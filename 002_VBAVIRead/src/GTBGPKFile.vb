@@ -34,7 +34,7 @@ Friend Class GTBGPKFile
 
         Dim offsetData() As Byte = data.getRealData(4, count * 4)
         Dim lengData() As Byte = data.getRealData(count * 4 + 4, count * 4)
-        Dim nameData() As Byte = data.getRealData(count * 8 + 4, data.getSize - count * 8 + 4)
+        Dim nameData() As Byte = data.getRealData(count * 8 + 4, data.getSize - count * 8 - 4)
 
         Dim pf As New PackageFile(name)
         Dim t As Integer = 0

@@ -1,0 +1,147 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+
+Public Class PackageTests
+    ''' <summary>Integers as 4 little-endian bytes, Longs as 8, Shorts as 2 big-endian, strings as ASCII.</summary>
+    Private Function bin(ByVal ParamArray parts() As Object) As Byte()
+        Dim ms As New MemoryStream()
+        For Each p As Object In parts
+            Dim b() As Byte
+            If TypeOf p Is Integer Then
+                b = BitConverter.GetBytes(CInt(p))
+            ElseIf TypeOf p Is Long Then
+                b = BitConverter.GetBytes(CLng(p))
+            ElseIf TypeOf p Is Short Then
+                b = BitConverter.GetBytes(CShort(p)).Reverse().ToArray()
+            ElseIf TypeOf p Is String Then
+                b = System.Text.Encoding.ASCII.GetBytes(CStr(p))
+            Else
+                b = CType(p, Byte())
+            End If
+            ms.Write(b, 0, b.Length)
+        Next
+        Return ms.ToArray()
+    End Function
+
+    Private Function pad(ByVal s As String, ByVal n As Integer) As String
+        Return s.PadRight(n, ControlChars.NullChar)
+    End Function
+
+    ''' <summary>
+    ''' Runs the action, pressing the button of that text in the modal dialog it shows; any other
+    ''' dialog is answered with OK and its texts are returned.
+    ''' </summary>
+    Private Function press(ByVal action As Action, ByVal button As String) As List(Of String)
+        Dim seen As New List(Of String)
+        Dim t As New Timer() With {.Interval = 100}
+        AddHandler t.Tick, Sub()
+                               Dim d As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal)
+                               If d Is Nothing Then Return
+                               Dim b As Button = d.Controls.OfType(Of Button)().FirstOrDefault(Function(c) c.Text = button)
+                               If b Is Nothing Then
+                                   seen.Add(String.Join(" ", d.Controls.OfType(Of Control)().Select(Function(c) c.Text)) & " " & CStr(d.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(d)))
+                                   d.DialogResult = DialogResult.OK
+                               Else
+                                   d.BeginInvoke(New Action(AddressOf b.PerformClick))
+                               End If
+                           End Sub
+        t.Start()
+        action()
+        t.Dispose()
+        Return seen
+    End Function
+
+    Private Function lastPackage() As PackageControl
+        Return TestFiles.window().MdiChildren.OfType(Of PackageControl)().Last()
+    End Function
+
+    <Fact>
+    Public Sub AfsItemOpensAndSaves()
+        ' Item 1: two MP3 frames (MPEG-1 layer 3, 128 kbit/s, 48 kHz: 384 bytes each); item 2: 3 bytes.
+        Dim mp3(767) As Byte
+        bin(&H4494FBFF).CopyTo(mp3, 0) : bin(&H4494FBFF).CopyTo(mp3, 384)
+        Dim names = bin(pad("song.mp3", 48), pad("two.bin", 48))
+        Dim afs = bin("AFS", New Byte() {0}, 2, 48, 768, 816, 3, 819, names.Length, New Byte(15) {}, mp3, New Byte() {7, 8, 9}, names)
+        Dim f As String = TestFiles.write("p.afs", afs)
+        Assert.Empty(TestFiles.answerDialogs(Sub() TestFiles.window().testFile(f)))
+        Dim frm As PackageControl = lastPackage()
+        Assert.Equal("two.bin (3)", frm.ListBox1.Items(1).ToString())
+        Dim audio As Integer = TestFiles.window().MdiChildren.OfType(Of WAVControl)().Count()
+        frm.ListBox1.SelectedIndex = 0
+        frm.btnOpen.PerformClick()
+        Assert.Equal(audio + 1, TestFiles.window().MdiChildren.OfType(Of WAVControl)().Count())
+        ' Save proposes the item's name in the dialog's folder, the current one (an empty one here).
+        Dim cwd As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(f), "out")).FullName
+        frm.ListBox1.SelectedIndex = 1
+        Assert.Empty(press(Sub() frm.btnSave.PerformClick(), "Save"))
+        Environment.CurrentDirectory = cwd
+        Assert.Equal(New Byte() {7, 8, 9}, File.ReadAllBytes(Path.Combine(Path.GetDirectoryName(f), "out", "two.bin")))
+    End Sub
+
+    ''' <summary>
+    ''' Each handler's layout with the items {1, 2, 3} and {4, 5}, opened as File > Open does.
+    ''' </summary>
+    <Theory>
+    <InlineData("p.mb")> <InlineData("p.nsa")> <InlineData("p.pk2")> <InlineData("p.ska")> <InlineData("p.pac")>
+    <InlineData("p.sm4")> <InlineData("p.arc")> <InlineData("p.bnd")> <InlineData("p.fjs")> <InlineData("p.fpk")>
+    <InlineData("p.gtb")> <InlineData("p.kcp")> <InlineData("p.lac")> <InlineData("p.awf")>
+    Public Sub HandlerPackageOpens(ByVal name As String)
+        Dim a() As Byte = {1, 2, 3}, b() As Byte = {4, 5}
+        Dim data() As Byte = Nothing
+        Select Case name
+            Case "p.mb" : data = bin("MB13CDVD", 2, 0, 2048, 0, pad("a", 36), 3L, New Byte(3) {}, pad("b", 36), 2L, New Byte(1931) {}, a, New Byte(2044) {}, b)
+            Case "p.nsa" : data = bin(2S, New Byte() {0, 0, 0, 36}, "a", New Byte(1) {}, 0S, 0S, 0S, 3S, 0S, 3S, "b", New Byte(1) {}, 0S, 3S, 0S, 2S, 0S, 2S, a, b)
+            Case "p.pk2" : data = bin(New Byte() {5}, "PACK2", 2, New Byte() {1}, "a", 30, 3, New Byte() {1}, "b", 33, 2, a, b)
+            Case "p.ska" : data = bin("IPF2", 2, pad("a", 16), 56, 3, pad("b", 16), 59, 2, a, b)
+            Case "p.pac" : data = bin("PAC1", 2, pad("a", 16), 3, New Byte(11) {}, pad("b", 16), 2, New Byte(11) {}, a, b)
+            Case "p.sm4"
+                TestFiles.write("p.bin", bin(a, New Byte(2044) {}, b))
+                data = bin("SM4L", 2, 0L, 0, 1, 3L, 1, 1, 2L)
+            Case "p.arc" : data = bin("ARC2", 2, 106, 3, New Byte() {40}, pad("a", 40), 109, 2, New Byte() {40}, pad("b", 40), a, b)
+            Case "p.bnd" : data = bin("BND", New Byte() {0}, 65535, 0, 0, 2, 64, 0, 0, 0, 68, 3, 64, 1, 71, 2, 66, "a", New Byte() {0}, "b", New Byte() {0}, a, b)
+            Case "p.fjs" : data = bin("FJSYS", New Byte(2) {}, 120, 4, 2, New Byte(63) {}, 0, 3, 120L, 2, 2, 123L, "a", New Byte() {0}, "b", New Byte() {0}, a, b)
+            Case "p.fpk" : data = bin(2, 68, 3, pad("a", 24), 71, 2, pad("b", 24), a, b)
+            Case "p.gtb"
+                TestFiles.write("p.gpk", bin(pad("JPEG", 32), 3, New Byte(27) {}, a, pad("JPEG", 32), 2, New Byte(27) {}, b))
+                data = bin(2, 0, 2, 0, 67, "a", New Byte() {0}, "b", New Byte() {0})
+            Case "p.kcp" : data = bin("KCAP", 2, 0, pad("a", 24), 80, 3, 0, pad("b", 24), 83, 2, a, b)
+            Case "p.lac" : data = bin("LAC", New Byte() {0}, 2, pad("a", 32), 3, 88, pad("b", 32), 2, 91, a, b)
+            Case "p.awf" : data = bin("1AWF", 64, 1, 2, 20, 0, 0, 64, 156, 3, 0, pad("a", 48), 64, 159, 2, 0, pad("b", 48), a, b)
+        End Select
+        Dim f As String = TestFiles.write(name, data)
+        Assert.Empty(TestFiles.answerDialogs(Sub() TestFiles.window().testFile(f)))
+        Dim pk As PackageControl = lastPackage()
+        Assert.Equal(f, pk.Text)
+        Assert.Equal(2, pk.ListBox1.Items.Count)
+        Assert.Equal(b, CType(pk.ListBox1.Items(1), PackageItem).itemData.getRealData())
+    End Sub
+
+    <Fact>
+    Public Sub WrongMagicIsNotSupported()
+        ' A KCAP layout with a wrong magic: every handler passes it on, and so does SaisyuuPack.
+        Dim f As String = TestFiles.write("bad.kcp", bin("KCAQ", 1, 0, pad("a", 24), 44, 3, 0, 0, 0))
+        Assert.Contains(TestFiles.answerDialogs(Sub() TestFiles.window().testFile(f)), Function(m) m.Contains("File format not supported"))
+    End Sub
+
+    ''' <summary>A 3x2 BMP (rows bottom-up, each padded to 4 bytes) with the given bits, palette and rows.</summary>
+    Private Function bmp(ByVal bits As Integer, ByVal pal() As Byte, ByVal rows() As Byte) As Byte()
+        Return bin("BM", 54 + pal.Length + rows.Length, 0, 54 + pal.Length, 40, 3, 2, 1 + bits * &H10000, 0, rows.Length, 0L, 0L, pal, rows)
+    End Function
+
+    <Fact>
+    Public Sub BmpOpensAsImage()
+        ' 24-bit, B G R: bottom row blue, -, (10, 20, 30); top row red, -, green.
+        Dim f As String = TestFiles.write("c.bmp", bmp(24, New Byte() {}, New Byte() {255, 0, 0, 0, 0, 0, 30, 20, 10, 0, 0, 0, 0, 0, 255, 0, 0, 0, 0, 255, 0, 0, 0, 0}))
+        Dim img As Bitmap = CType(New BMPFile().handleData(f, TestFiles.open(f), TestFiles.window()), ImageFile).getImage()
+        Assert.Equal({Color.Red, Color.Lime, Color.Blue, Color.FromArgb(10, 20, 30)}.Select(Function(c) c.ToArgb()),
+                     {img.GetPixel(0, 0), img.GetPixel(2, 0), img.GetPixel(0, 1), img.GetPixel(2, 1)}.Select(Function(c) c.ToArgb()))
+        ' 8-bit: palette entries are B, G, R; index 1 (red) is the top left.
+        Dim f8 As String = TestFiles.write("c8.bmp", bmp(8, New Byte() {255, 0, 0, 0, 0, 0, 255, 0}.Concat(New Byte(1015) {}).ToArray(), New Byte() {0, 0, 0, 0, 1, 0, 0, 0}))
+        img = CType(New BMPFile().handleData(f8, TestFiles.open(f8), TestFiles.window()), ImageFile).getImage()
+        Assert.Equal(Color.Red.ToArgb(), img.GetPixel(0, 0).ToArgb())
+        Dim viewers As Integer = TestFiles.window().MdiChildren.OfType(Of PictureViewer)().Count()
+        Assert.Empty(TestFiles.answerDialogs(Sub() TestFiles.window().testFile(f)))
+        Assert.Equal(viewers + 1, TestFiles.window().MdiChildren.OfType(Of PictureViewer)().Count())
+    End Sub
+End Class
