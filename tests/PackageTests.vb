@@ -27,30 +27,6 @@ Public Class PackageTests
         Return s.PadRight(n, ControlChars.NullChar)
     End Function
 
-    ''' <summary>
-    ''' Runs the action, pressing the button of that text in the modal dialog it shows; any other
-    ''' dialog is answered with OK and its texts are returned.
-    ''' </summary>
-    Private Function press(ByVal action As Action, ByVal button As String) As List(Of String)
-        Dim seen As New List(Of String)
-        Dim t As New Timer() With {.Interval = 100}
-        AddHandler t.Tick, Sub()
-                               Dim d As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal)
-                               If d Is Nothing Then Return
-                               Dim b As Button = d.Controls.OfType(Of Button)().FirstOrDefault(Function(c) c.Text = button)
-                               If b Is Nothing Then
-                                   seen.Add(String.Join(" ", d.Controls.OfType(Of Control)().Select(Function(c) c.Text)) & " " & CStr(d.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(d)))
-                                   d.DialogResult = DialogResult.OK
-                               Else
-                                   d.BeginInvoke(New Action(AddressOf b.PerformClick))
-                               End If
-                           End Sub
-        t.Start()
-        action()
-        t.Dispose()
-        Return seen
-    End Function
-
     Private Function lastPackage() As PackageControl
         Return TestFiles.window().MdiChildren.OfType(Of PackageControl)().Last()
     End Function
@@ -70,13 +46,10 @@ Public Class PackageTests
         frm.ListBox1.SelectedIndex = 0
         frm.btnOpen.PerformClick()
         Assert.Equal(audio + 1, TestFiles.window().MdiChildren.OfType(Of WAVControl)().Count())
-        ' Save proposes the item's name in the dialog's folder, the current one (an empty one here).
-        Dim cwd As String = Environment.CurrentDirectory
-        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(f), "out")).FullName
         frm.ListBox1.SelectedIndex = 1
-        Assert.Empty(press(Sub() frm.btnSave.PerformClick(), "Save"))
-        Environment.CurrentDirectory = cwd
-        Assert.Equal(New Byte() {7, 8, 9}, File.ReadAllBytes(Path.Combine(Path.GetDirectoryName(f), "out", "two.bin")))
+        Dim target As String = Path.Combine(Path.GetDirectoryName(f), "two.bin")
+        TestFiles.answerDialogs(Sub() frm.btnSave.PerformClick(), DialogResult.OK, TestFiles.saveTo(target))
+        Assert.Equal(New Byte() {7, 8, 9}, File.ReadAllBytes(target))
     End Sub
 
     ''' <summary>
