@@ -59,7 +59,7 @@ Public Class AudioTests
                            End Sub
         t.Start()
         Try
-            GetType(WAVControl).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(w, New Object() {w, EventArgs.Empty})
+            TestFiles.click(w, handler)
         Finally
             t.Dispose()
         End Try
