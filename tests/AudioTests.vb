@@ -172,6 +172,8 @@ Public Class AudioTests
     <Fact>
     Public Sub FiltersChainAndAreListed()
         Dim w As WAVControl = openWindow(TestFiles.write("e.wav", makeWAV(50000)))
+        ' A writer takes only the 32-bit samples of the reader filter.
+        Assert.Equal({"Unhandled formats."}, menu(w, "mnuLPCM24Write_Click"))
         For Each h As String In {"mnuLPCMRead_Click", "mnuDRFilter_Click", "mnuDRCFilter_Click", "mnuDiffiential_Click", "mnuIntegral_Click", "mnuNormalize_Click", "mnuLPCM24Write_Click"}
             Assert.Empty(menu(w, h, AddressOf fullLevel))
         Next

@@ -50,12 +50,17 @@ Public Class MainWindowTests
 
     <Fact>
     Public Sub OpenDialogOpensEveryChosenFileAndReportsFailures()
-        Dim files() As String = {TestFiles.write("a.wav", wav()), TestFiles.write("none.bin", New Byte(15) {}), TestFiles.write("bad.dts", dts(4))}
+        ' The third is a WAV without a fmt chunk.
+        Dim files() As String = {TestFiles.write("a.wav", wav()), TestFiles.write("none.bin", New Byte(15) {}),
+                                 TestFiles.write("nofmt.wav", TestFiles.chunk("RIFF", TestFiles.chunk("data", New Byte(3) {}), "WAVE")), TestFiles.write("bad.dts", dts(4))}
         Dim before As Integer = TestFiles.window().MdiChildren.Length
         Dim msgs = TestFiles.answerDialogs(Sub() TestFiles.click(TestFiles.window(), "mnuOpen_Click"), DialogResult.OK, TestFiles.saveTo(String.Join(" ", files.Select(Function(n) ChrW(34) & n & ChrW(34)))))
         Assert.Equal(before + 1, TestFiles.window().MdiChildren.Length)
         Assert.Contains(msgs, Function(m) m.Contains("File format not supported (" & files(1) & ")"))
         Assert.Contains(msgs, Function(m) m.Contains("Error in parsing the data"))
+        ' The parse error leaves the main menu, and the WAV window that failed to load is closed.
+        Assert.Same(TestFiles.window().mnuAVIRead, TestFiles.window().Menu)
+        Assert.DoesNotContain(Application.OpenForms.Cast(Of Form)(), Function(c) TypeOf c Is WAVControl AndAlso c.MdiParent Is Nothing AndAlso c.Visible)
     End Sub
 
     <Fact>

@@ -113,6 +113,17 @@ Public Class PackageTests
         Dim f8 As String = TestFiles.write("c8.bmp", bmp(8, New Byte() {255, 0, 0, 0, 0, 0, 255, 0}.Concat(New Byte(1015) {}).ToArray(), New Byte() {0, 0, 0, 0, 1, 0, 0, 0}))
         img = CType(New BMPFile().handleData(f8, TestFiles.open(f8), TestFiles.window()), ImageFile).getImage()
         Assert.Equal(Color.Red.ToArgb(), img.GetPixel(0, 0).ToArgb())
+        ' The top left red again in 32 bits (the fourth byte is no alpha), 16 bits (5-5-5) and 4 bits
+        ' (palette index 1).
+        Dim others As New Dictionary(Of Integer, Byte()) From {
+            {32, bmp(32, New Byte() {}, New Byte(11) {}.Concat(New Byte() {0, 0, 255, 0}).Concat(New Byte(7) {}).ToArray())},
+            {16, bmp(16, New Byte() {}, New Byte(7) {}.Concat(New Byte() {0, &H7C}).Concat(New Byte(5) {}).ToArray())},
+            {4, bmp(4, New Byte() {0, 0, 0, 0, 0, 0, 255, 0}.Concat(New Byte(55) {}).ToArray(), New Byte(3) {}.Concat(New Byte() {&H10, 0, 0, 0}).ToArray())}}
+        For Each pair In others
+            Dim fo As String = TestFiles.write("c" & pair.Key & ".bmp", pair.Value)
+            img = CType(New BMPFile().handleData(fo, TestFiles.open(fo), TestFiles.window()), ImageFile).getImage()
+            Assert.Equal(Color.Red.ToArgb(), img.GetPixel(0, 0).ToArgb())
+        Next
         Dim viewers As Integer = TestFiles.window().MdiChildren.OfType(Of PictureViewer)().Count()
         Assert.Empty(TestFiles.answerDialogs(Sub() TestFiles.window().testFile(f)))
         Assert.Equal(viewers + 1, TestFiles.window().MdiChildren.OfType(Of PictureViewer)().Count())

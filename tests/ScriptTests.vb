@@ -47,7 +47,7 @@ Public Class ScriptTests
 
     <Fact>
     Public Sub ExportedScriptGivesTheSameLayout()
-        Dim f As String = tenFrames("exp.avi")
+        Dim f As String = tenFrames("expscript.avi")
         Dim avi As New AVIFileNew(f, TestFiles.window())
         avi.insertDrop120(TestFiles.window(), 1, New ASCFile(script("exp.asc", twoLines)))
         Dim exported As String = TestFiles.write("exported.asc", New Byte() {})

@@ -929,6 +929,8 @@ Public Class AVIControlNew
         hsbPosition.Maximum = theFile.getTotalVideoFrame + 100 - 2
         hsbPosition.SmallChange = 1
         hsbPosition.LargeChange = 100
+        ' The Frame Sizes view disables the bar when every frame fits; every frame can be decoded.
+        hsbPosition.Enabled = True
         ' The scroll bar starts at the decoder's current frame, so the position matches the frame
         ' the decoder is on.
         hsbPosition.Value = vDecoder.getCurrentFrameNumber

@@ -434,7 +434,7 @@ Public Class AVIFile
     Public Function getAudioStream(ByVal index As Integer) As AudioStream Implements IAudioFile.getAudioStream
         Dim i, j, stmNum As Integer
         Dim hdrl As RIFFLIST, strl As RIFFLIST
-        Dim audio As AudioStream
+        Dim audio As AudioStream, found As Boolean = False
         Dim movi As RIFFLIST, frl As ArrayList
 
         stmNum = 0 : hdrl = CType(findChunk("hdrl"), RIFFLIST)
@@ -447,9 +447,7 @@ Public Class AVIFile
                     strl = CType(hdrl.dataList(j), RIFFLIST)
                     If DataConverter.byte2String(CType(strl.findChunk("strh"), RIFFstrh).strType, 0, 4) = "auds" Then
                         If i = index Then
-                            audio = New AudioStream(CType(strl.findChunk("strf"), RIFFstrfauds).waveformat_extended_tag, frl, False)
-                            If Not strl.findChunk("strn") Is Nothing Then _
-                                audio.setName(CType(strl.findChunk("strn"), RIFFstrn).getString)
+                            found = True
                             Exit While
                         Else
                             i += 1
@@ -462,12 +460,16 @@ Public Class AVIFile
             End If
             j += 1
         End While
-        If Not audio Is Nothing Then
+        If found Then
             j = 0 : While j < chunkList.Count
                 movi = CType(CType(chunkList.Item(j), RIFFLIST).findChunk("movi"), RIFFLIST)
                 addAudioFrames(frl, movi, stmNum)
                 j += 1
             End While
+            ' The stream computes its offsets from the list, so it is made once the list is filled.
+            audio = New AudioStream(CType(strl.findChunk("strf"), RIFFstrfauds).waveformat_extended_tag, frl, False)
+            If Not strl.findChunk("strn") Is Nothing Then _
+                audio.setName(CType(strl.findChunk("strn"), RIFFstrn).getString)
             ' VBR is assumed when the stream header's dwRate is 0.
             audio.isVBR = CType(strl.findChunk("strh"), RIFFstrh).dwRate = 0
         End If
@@ -545,6 +547,7 @@ Public Class AVIFile
         If Not percent.isCancelled Then file = New AVIFile(percent, Video, audio, 0)
         If Not percent.isCancelled Then
             chunkList = file.chunkList
+            vsBuffer0 = Nothing
             changeInfoChunk(info)
         End If
 

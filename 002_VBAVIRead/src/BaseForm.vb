@@ -281,6 +281,7 @@ Public Class BaseForm
                 End If
             End If
         Catch ex As Exception
+            AVIRead.percent.close()
             MessageBox.Show("Error in parsing the data")
             Return True
         End Try

@@ -311,7 +311,7 @@ Public Class DataConverter
         Dim retStr As String = ""
 
         mask = 1073741824
-        If value > 0 Then
+        If value < 0 Then
             retStr = "1"
         Else
             retStr = "0"

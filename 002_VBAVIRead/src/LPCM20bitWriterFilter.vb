@@ -14,7 +14,7 @@ Public Class LPCM20bitWriterFilter
     Private destSize As Long
 
     Public Sub New(ByVal percent As IProgressionViewer, ByVal format As WAVEFORMATEX, ByVal size As Long)
-        If format.wFormatTag <> 1 And format.wBitsPerSamples <> 32 Then
+        If format.wFormatTag <> 1 Or format.wBitsPerSamples <> 32 Then
             Throw (New Exception("Unhandled formats."))
         End If
         srcFormat = format

@@ -81,7 +81,7 @@ Public Class RIFFINFO
         ' copy a name and size
 
         DataConverter.string2Byte(getRIFFType, data, 0)
-        DataConverter.writeInt32(data, 4, data.Length - 8)
+        DataConverter.writeInt32(data, 4, field.Length)
 
         ' copy the data value
 

@@ -382,7 +382,11 @@ Public Class WAVControl
     End Sub
 
     Private Sub WAVControl_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
-        If toClose Then Me.Close()
+        If toClose Then
+            ' The failed load left the form disabled (toDisable), and a disabled form is not closed.
+            Me.Enabled = True
+            Me.Close()
+        End If
     End Sub
 
     Private Sub WAVControl_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.EnabledChanged
