@@ -22,4 +22,17 @@ Public Class AC3Tests
         Assert.Equal(6, CInt(s.getFormat().nChannels))
         Assert.Equal(48000, CInt(s.getFormat().nAvgBytesPerSec))
     End Sub
+
+    <Fact>
+    Public Sub DtsHandlerReturnsItsFrames()
+        ' Three 1024-byte DTS core frames: 16 blocks, amode 9 (five channels), 48 kHz.
+        Dim frame(1023) As Byte
+        Array.Copy(New Byte() {&H7F, &HFE, &H80, 1, &HFC, &H3C, &H3F, &HF2, &H74}, frame, 9)
+        Dim f As String = TestFiles.write("a.dts", frame.Concat(frame).Concat(frame).ToArray())
+        Dim s As AudioStream = DirectCast(New DTSFile().handleData(f, TestFiles.open(f), TestFiles.window()), AudioStream)
+        Assert.Equal(3, s.getDataList().Count)
+        Assert.Equal(1024L, CType(s.getDataList()(2), IStreamData).getSize())
+        Assert.Equal(&H2001, CInt(s.getFormat().wFormatTag))
+        Assert.Equal(5, CInt(s.getFormat().nChannels))
+    End Sub
 End Class

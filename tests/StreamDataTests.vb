@@ -33,4 +33,21 @@ Public Class StreamDataTests
         Assert.Equal(New Byte() {4, 5}, pk.item(1).itemData.getRealData())
         Assert.Null(New MRGFile().handleData(f, TestFiles.open(TestFiles.write("n.bin", New Byte(15) {})), TestFiles.window()))
     End Sub
+
+    <Fact>
+    Public Sub ShortAvihSavesAsAFullHeader()
+        ' A 36-byte avih read from the file as RIFFLIST reads it saves as the 64 bytes of a new one.
+        Dim reader As New BinaryReader(New MemoryStream(New Byte(35) {}))
+        Dim avih As New RIFFavih(TestFiles.window(), "avih", reader, 36)
+        Dim ms As New MemoryStream()
+        avih.saveChunk(TestFiles.window(), reader, New BinaryWriter(ms))
+        Assert.Equal(64L, ms.Length)
+    End Sub
+
+    <Fact>
+    Public Sub Int64KeepsTheSignOfTheHighWord()
+        Dim b(7) As Byte
+        VB_AVIRead.DataConverter.writeInt64(b, 0, -1)
+        Assert.Equal(-1L, VB_AVIRead.DataConverter.readInt64(b, 0))
+    End Sub
 End Class

@@ -66,9 +66,9 @@ Public Class DTSFile
                 Case 10, 11, 12
                     format.nChannels = 6
                 Case 13
-                    format.nChannels = 6
+                    format.nChannels = 7
                 Case 14, 15
-                    format.nChannels = 6
+                    format.nChannels = 8
             End Select
 
             ' lff 1 or 2 means an LFE channel is present, adding one; e.g. amode 9 with LFE gives
@@ -229,9 +229,9 @@ Public Class DTSFile
                 Case 10, 11, 12
                     format.nChannels = 6
                 Case 13
-                    format.nChannels = 6
+                    format.nChannels = 7
                 Case 14, 15
-                    format.nChannels = 6
+                    format.nChannels = 8
             End Select
 
             If (lfe = 1 Or lfe = 2) Then format.nChannels += 1
@@ -281,6 +281,8 @@ Public Class DTSFile
             format.wBitsPerSamples = 0
             format.cbSize = 0
             format.size = 12 + 2 + 4
+            audStm = New AudioStream(format, frameList, True)
+            audStm.isVBR = False
         End If
 
         Return audStm

@@ -153,7 +153,7 @@ Friend Class DataConverter
     Friend Shared Sub writeInt64(ByVal buffer() As Byte, ByVal offset As Integer, ByVal value As Long)
         writeInt32(buffer, offset, value And &H7FFFFFFF)
         If (value And &H80000000L) <> 0 Then buffer(offset + 3) = CByte(buffer(offset + 3) Or &H80)
-        writeInt32(buffer, offset + 4, value \ 4294967296)
+        writeInt32(buffer, offset + 4, value >> 32)
     End Sub
 #End Region
 
@@ -307,7 +307,7 @@ Friend Class DataConverter
 
     Public Shared Function byte2UString(ByVal buffer() As Byte, ByVal offset As Integer, ByVal length As Integer) As String
         Dim ch(CInt(Int(length / 2 - 1))) As Char, i As Integer
-        For i = 0 To (length And &HFFFE) - 1 Step 2
+        For i = 0 To (length And &HFFFFFFFE) - 1 Step 2
             ch(i \ 2) = ChrW(readUInt16(buffer, offset + i))
             If ch(i \ 2) = ChrW(0) Then Exit For
         Next
@@ -316,7 +316,7 @@ Friend Class DataConverter
 
     Public Shared Function byte2MUString(ByVal buffer() As Byte, ByVal offset As Integer, ByVal length As Integer) As String
         Dim ch(CInt(Int(length / 2 - 1))) As Char, i As Integer
-        For i = 0 To (length And &HFFFE) - 1 Step 2
+        For i = 0 To (length And &HFFFFFFFE) - 1 Step 2
             ch(i \ 2) = ChrW(readMUInt16(buffer, offset + i))
             If ch(i \ 2) = ChrW(0) Then Exit For
         Next

@@ -33,6 +33,7 @@ Public Class RIFFavih
     ''' byte of an odd length.
     ''' </summary>
     Public Sub New(ByVal percent As IProgressionViewer, ByVal name As String, ByVal reader As IO.BinaryReader, ByVal length As Integer)
+        Me.New()
         Dim available As Integer = Math.Max(0, length)
         If reader.BaseStream.CanSeek Then
             available = CInt(Math.Min(CLng(available), Math.Max(0L, reader.BaseStream.Length - reader.BaseStream.Position)))

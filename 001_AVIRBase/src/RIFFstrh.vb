@@ -91,9 +91,7 @@ Public Class RIFFstrh
                 dwStart = DataConverter.readInt32(buffer, offset + 36)
                 dwLength = DataConverter.readInt32(buffer, offset + 40)
                 dwSuggestedBufferSize = DataConverter.readInt32(buffer, offset + 44)
-                ' dwQuality is not read, so after readHeader it is 0, and saveChunk writes 0
-                ' unless it is set in between.
-                dwQuality = 0
+                dwQuality = DataConverter.readInt32(buffer, offset + 48)
                 dwSampleSize = DataConverter.readInt32(buffer, offset + 52)
                 rcFrame = New Clipper(buffer, offset + 56)
             End If

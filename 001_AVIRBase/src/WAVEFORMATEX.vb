@@ -3,8 +3,8 @@ Option Explicit On
 
 ''' <summary>
 ''' Holds one audio format block. The size field decides which trailing fields are read, written and
-''' printed, so the constructor, getBytes and ToString all test it against the same limits: 14, 16
-''' and 18.
+''' printed, so the constructor, getBytes and ToString all test it against the same limits: a field
+''' is taken only when the size covers all of it, 16 for wBitsPerSamples and 18 for cbSize.
 ''' </summary>
 Public Class WAVEFORMATEX
 
@@ -66,10 +66,10 @@ Public Class WAVEFORMATEX
         nAvgBytesPerSec = DataConverter.readInt32(buffer, offset + 8)
         nBlockAlign = DataConverter.readInt16(buffer, offset + 12)
 
-        ' Fields past the first 14 bytes are read only when the declared size reaches them. If
-        ' they are not read, they keep their default of 0.
-        If size > 14 Then wBitsPerSamples = DataConverter.readInt16(buffer, offset + 14)
-        If size > 16 Then cbSize = DataConverter.readInt16(buffer, offset + 16)
+        ' Fields past the first 14 bytes are read only when the declared size covers them whole.
+        ' If they are not read, they keep their default of 0.
+        If size >= 16 Then wBitsPerSamples = DataConverter.readInt16(buffer, offset + 14)
+        If size >= 18 Then cbSize = DataConverter.readInt16(buffer, offset + 16)
         ' When size is 18 or less, other is not assigned here and stays Nothing. Example: size 22
         ' copies the 4 bytes at offset + 18 through offset + 21.
         If size > 18 Then other = DataConverter.copyBytes(buffer, offset + 18, size - 18)
@@ -90,8 +90,8 @@ Public Class WAVEFORMATEX
         DataConverter.writeInt32(buffer, 4, nSamplesPerSec)
         DataConverter.writeInt32(buffer, 8, nAvgBytesPerSec)
         DataConverter.writeInt16(buffer, 12, nBlockAlign)
-        If (size > 14) Then DataConverter.writeInt16(buffer, 14, wBitsPerSamples)
-        If (size > 16) Then DataConverter.writeInt16(buffer, 16, cbSize)
+        If (size >= 16) Then DataConverter.writeInt16(buffer, 14, wBitsPerSamples)
+        If (size >= 18) Then DataConverter.writeInt16(buffer, 16, cbSize)
         ' Takes size - 18 bytes from the start of other and places them after cbSize.
         If (size > 18) Then DataConverter.copyBytes(other, 0, buffer, 18, size - 18)
 
@@ -551,8 +551,8 @@ Public Class WAVEFORMATEX
             "nBlockAlign = " & nBlockAlign.ToString()
         ' Fields are printed only when the block size covers them, using the same limits as the
         ' constructor. For a 14-byte block the summary ends at nBlockAlign.
-        If size > 14 Then str = str & vbCrLf & "wBitsPerSamples = " & wBitsPerSamples.ToString()
-        If size > 16 Then str = str & vbCrLf & "cbSize = " & cbSize.ToString()
+        If size >= 16 Then str = str & vbCrLf & "wBitsPerSamples = " & wBitsPerSamples.ToString()
+        If size >= 18 Then str = str & vbCrLf & "cbSize = " & cbSize.ToString()
 
         Return str
     End Function

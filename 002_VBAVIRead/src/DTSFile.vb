@@ -66,9 +66,9 @@ Public Class DTSFile
                 Case 10, 11, 12
                     format.nChannels = 6
                 Case 13
-                    format.nChannels = 6
+                    format.nChannels = 7
                 Case 14, 15
-                    format.nChannels = 6
+                    format.nChannels = 8
             End Select
             ' lff values 1 and 2 add one LFE channel on top of the amode count.
             If frame.lff = 1 Or frame.lff = 2 Then format.nChannels = format.nChannels + 1

@@ -136,7 +136,7 @@ Public Class DataConverter
         If (value And 2147483648) <> 0 Then
             buffer(offset + 3) = buffer(offset + 3) Or 128
         End If
-        writeInt32(buffer, offset + 4, CInt(value \ 4294967296))
+        writeInt32(buffer, offset + 4, CInt(value >> 32))
     End Sub
 
 
@@ -252,7 +252,7 @@ Public Class DataConverter
         ' byte is ignored.
         Dim carr(Math.Floor(length / 2 - 1)) As Char
         Dim i As Integer = 0
-        While i * 2 < (length And &HFFFE)
+        While i * 2 < (length And &HFFFFFFFE)
             ' A negative readInt16 result is still valid for ChrW, so the full 16-bit range maps.
             carr(i) = ChrW(readInt16(buffer, offset + i * 2))
             If carr(i) = ControlChars.NullChar Then

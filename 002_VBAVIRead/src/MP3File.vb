@@ -8,7 +8,7 @@ Public Class MP3File
     Public format As WAVEFORMATEX 'the only relevant audio format
     Public frameList As ArrayList 'contains only IStreamData
     ''' <summary>
-    ''' Indexed by the 4-bit bitrate field of the header. Index 0 gives a frame length of 0.
+    ''' Indexed by the 4-bit bitrate field of the header. Index 0 and 15 are rejected before any lookup.
     ''' </summary>
     Public Shared ReadOnly bitrateL3() As Integer = New Integer() {0, 32, 40, 48, 56, 64, 80, 96, 112, 128, 160, 192, 224, 256, 320}
     ''' <summary>
@@ -44,6 +44,8 @@ Public Class MP3File
             sampRate = (buffer(2) And &HC) \ 4
             padding = (buffer(2) And &H2) \ 2
             channelMode = (buffer(3) And &HC0) \ 64
+            ' Bitrate index 0 or 15 and sample-rate index 3 give no frame length, so each ends parsing.
+            If version = 0 OrElse version >= bitrateL3.Length OrElse sampRate > 2 Then Exit While
 
             'Why in H³ is it always 44.1 in these calculations..?
             'Shouldn't that be FS/1000??
