@@ -93,6 +93,7 @@ Public Class AVIControlNew
         Else
             theFile = fileObj
             cs = New ColorSpace
+            vDecoder = New VFWDecompressor(theFile.getVideoStream(0), cs)
         End If
 
         Dim bmpinfo As BITMAPINFOHEADER = theFile.getVideoStream(0).bmpInfoHdr

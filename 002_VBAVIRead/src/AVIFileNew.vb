@@ -852,7 +852,7 @@ Public Class AVIFileNew
       End If
 
       close()
-      Dim a As Integer = video.VideoFrames.Count
+      Dim a As Integer = If(video Is Nothing, 0, video.VideoFrames.Count)
       While a > 0
         a -= 1
         video.VideoFrames.RemoveAt(a)

@@ -218,7 +218,7 @@ Public Class RIFFLIST
                     0, 4) = "rec " Then
                 i = 0
                 With DirectCast(format, RIFFLIST)
-                    Do While i < .dataList.Count
+                    Do While i < .dataList.Count And j < ix01.indexes.Count
                         readFormat(DirectCast(.dataList(i), IRIFFFormat), ix01, j)
                         i += 1
                     Loop

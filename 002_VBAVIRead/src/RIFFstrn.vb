@@ -82,7 +82,7 @@ Public Class RIFFstrn
         Dim buffer As Byte() = New Byte(CInt(getSize() - 1 + (getSize() And 1))) {}
 
         string2Byte(getRIFFType, buffer, 0)
-        writeInt32(buffer, 4, buffer.Length - 8)
+        writeInt32(buffer, 4, field.Length)
         copyBytes(field, 0, buffer, 8, field.Length)
         If (getSize() And 1) = 1 Then buffer(buffer.Length - 1) = 0
         writer.Write(buffer, 0, buffer.Length)

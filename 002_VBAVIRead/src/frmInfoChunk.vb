@@ -73,8 +73,12 @@ Public Class frmInfoChunk
     End Sub
 
     Private Sub btnCopy_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCopy.Click
-        'copy all the change into out clip board
-        AVIRead.myClipBoard = infoList
+        'copy all the change into out clip board; a copy, so later edits leave it alone
+        Dim copy As New RIFFLIST("INFO")
+        For Each item As Object In infoList.dataList
+            copy.dataList.Add(If(TypeOf item Is RIFFINFO, New RIFFINFO(CType(item, RIFFINFO)), item))
+        Next
+        AVIRead.myClipBoard = copy
     End Sub
 
     Private Sub btnPaste_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnPaste.Click
