@@ -198,4 +198,30 @@ Public Class MainWindowTests
         Assert.True(w.IsDisposed)
         Assert.All(c, Sub(f) Assert.True(f.IsDisposed))
     End Sub
+    Private Class NoChapters
+        Implements ChapterHandler
+        Public Function getChapters() As ArrayList Implements ChapterHandler.getChapters
+            Return New ArrayList
+        End Function
+        Public Sub updateChapters(ByVal chapters As ArrayList) Implements ChapterHandler.updateChapters
+        End Sub
+        Public Sub updatePosition(ByVal frameNo As Integer) Implements ChapterHandler.updatePosition
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ChapterImportReadsTimecodeAndNamedLists()
+        ' At 25 fps; the semicolon form counts drop-frame frames at 30000/1001.
+        Dim frm As New frmChapters(New NoChapters(), 25, 1, "")
+        frm.Show()
+        Dim import = Function(name As String, lines As String)
+                         Dim f As String = TestFiles.write(name, Text.Encoding.ASCII.GetBytes(lines))
+                         TestFiles.answerDialogs(Sub() TestFiles.click(frm, "btnImport_Click"), DialogResult.OK, TestFiles.saveTo(f))
+                         Return frm.lbChapter.Items.Cast(Of Object).Select(Function(c) c.ToString()).ToArray()
+                     End Function
+        Assert.Equal({"0, ", "263, ", "15000, "}, import("ch.txt", "00:00:00;00" & vbCrLf & "00:00:10;15" & vbCrLf & "00:10:00;00" & vbCrLf))
+        ' The last time line has no name line after it.
+        Assert.Equal({"0, Start", "250, "}, import("ch2.txt", "CHAPTER01=00:00:00.000" & vbCrLf & "CHAPTER01NAME=Start" & vbCrLf & "CHAPTER02=00:00:10.000" & vbCrLf))
+        frm.Close()
+    End Sub
 End Class

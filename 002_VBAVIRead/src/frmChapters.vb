@@ -224,12 +224,14 @@ Partial Friend Class frmChapters
 			Exit Sub
 		End If
 		
+		Dim stm As MyStreamReader = Nothing
 		Try
 			Dim ret As System.Collections.ArrayList
 			ret = New System.Collections.ArrayList
-			Dim stm As MyStreamReader
 			Dim str As String
 			Dim retch As Chapter
+			Dim tc As String()
+			Dim m As Integer
 			stm = New MyStreamReader(fd.FileName)
 			str = stm.readLine
 			' The first line selects the format. An unrecognised first line leaves ret empty, so
@@ -304,7 +306,7 @@ Partial Friend Class frmChapters
 						retch.frameNo = parseFrameTime(str)
 						' Reads the NAME line that follows the time line.
 						str = stm.readLine
-						If str.IndexOf("NAME=") <> -1 Then
+						If Not str Is Nothing AndAlso str.IndexOf("NAME=") <> -1 Then
 							retch.name = str.Substring(str.IndexOf("=") + 1)
 						Else
 							If ret.Count < chapList.Count Then
@@ -319,7 +321,10 @@ Partial Friend Class frmChapters
 				While Not str Is Nothing
 					If str <> "" Then
 						retch = New Chapter
-						retch.frameNo = parseFrameTime(str)
+						' Drop-frame "h:m:s;f": frames 0 and 1 of each minute but every tenth are skipped.
+						tc = str.Split(":"c, ";"c)
+						m = CInt(tc(0)) * 60 + CInt(tc(1))
+						retch.frameNo = parseFrameNum((m * 60 + CInt(tc(2))) * 30 + CInt(tc(3)) - 2 * (m - m \ 10))
 						If ret.Count < chapList.Count Then
 							retch.name = CType(chapList(ret.Count), Chapter).name
 						End If
@@ -335,6 +340,9 @@ Partial Friend Class frmChapters
 				updateList()
 			End If
 		Catch ex As Exception
+			If stm Is Nothing = False Then
+				stm.close()
+			End If
 			MessageBox.Show("Error in reading the file")
 		End Try
 	End Sub
