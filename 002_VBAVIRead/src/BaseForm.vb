@@ -16,6 +16,7 @@ Public Class BaseForm
     Dim blnDragDrop As Boolean = False
     Dim dropSource As DragEventArgs
     Private Shared ReadOnly bgColor As Color = Color.White
+    Private Shared ReadOnly bgBrush As Brush = New SolidBrush(bgColor)
     Private cancelled As Boolean
     Dim lastWidth As Integer
     ''' <summary>
@@ -296,9 +297,10 @@ Public Class BaseForm
             Dim obj As New StreamReader(base)
             fname = New BinaryReader(obj.BaseStream)
             Dim data As New FileData(fname, 0, fname.BaseStream.Length)
-            ' The reader is closed only when no viewer was opened; otherwise it stays open behind
-            ' the FileData passed on.
-            If testStream(base, data) Then
+            Dim buf() As Byte = data.getRealData(0, &H200)
+            ' The reader is closed when no viewer was opened, or when the AVI, WAV or LIME viewer
+            ' opened the file again by name; otherwise it stays open behind the FileData passed on.
+            If testStream(base, data) Or AVIControl.support(buf) Or WAVControl.support(buf) Or LimeFile.isThisSupported(buf, 0) Then
                 fname.Close()
             End If
         Catch ex As IOException
@@ -378,11 +380,14 @@ Public Class BaseForm
         ' is redrawn, which keeps frequent progress calls cheap.
         If lastWidth <> Width Then
             lastWidth = Width
+            Dim oldImage As Image = pbPercent.Image
             pbPercent.Image = New Bitmap(pbPercent.Width, pbPercent.Height, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+            If oldImage IsNot Nothing Then oldImage.Dispose()
             If viewPercent Then
                 If lastBase <= 0 Then
                     Dim aux As Graphics = Graphics.FromImage(pbPercent.Image)
-                    aux.FillRectangle(New SolidBrush(bgColor), 0, 0, pbPercent.Width, pbPercent.Height)
+                    aux.FillRectangle(bgBrush, 0, 0, pbPercent.Width, pbPercent.Height)
+                    aux.Dispose()
                     updText()
                     pbPercent.Refresh()
                     lastViewBase = lastBase
@@ -391,7 +396,8 @@ Public Class BaseForm
                     Dim percent As Integer = getWidth(lastValue)
                     Dim aux As Graphics = Graphics.FromImage(pbPercent.Image)
                     aux.FillRectangle(theBrush, 0, 0, percent, pbPercent.Height)
-                    aux.FillRectangle(New SolidBrush(bgColor), percent + 1, 0, pbPercent.Width - percent, pbPercent.Height)
+                    aux.FillRectangle(bgBrush, percent + 1, 0, pbPercent.Width - percent, pbPercent.Height)
+                    aux.Dispose()
                     updText()
                     pbPercent.Refresh()
                     lastViewBase = lastBase
@@ -405,7 +411,8 @@ Public Class BaseForm
             If lastBase <= 0 Then
                 If lastViewBase <> lastBase Then
                     Dim aux As Graphics = Graphics.FromImage(pbPercent.Image)
-                    aux.FillRectangle(New SolidBrush(bgColor), 0, 0, pbPercent.Width, pbPercent.Height)
+                    aux.FillRectangle(bgBrush, 0, 0, pbPercent.Width, pbPercent.Height)
+                    aux.Dispose()
                     lastViewBase = lastBase
                     updText()
                     pbPercent.Refresh()
@@ -415,7 +422,8 @@ Public Class BaseForm
                 If percent > lastLength Then
                     Dim aux As Graphics = Graphics.FromImage(pbPercent.Image)
                     aux.FillRectangle(theBrush, 0, 0, percent, pbPercent.Height)
-                    aux.FillRectangle(New SolidBrush(bgColor), percent + 1, 0, pbPercent.Width - percent, pbPercent.Height)
+                    aux.FillRectangle(bgBrush, percent + 1, 0, pbPercent.Width - percent, pbPercent.Height)
+                    aux.Dispose()
                     lastLength = percent
                     lastViewBase = lastBase
                     updText()
@@ -445,6 +453,7 @@ Public Class BaseForm
         If lastBase >= 0 Then au = au & " " & CInt(lastValue / lastBase * 100).ToString & "%"
         Dim aux As Graphics = Graphics.FromImage(pbPercent.Image)
         aux.DrawString(au, theFont, fontBrush, 0, 0)
+        aux.Dispose()
     End Sub
 
     Private Function getWidth(ByVal percent As Long) As Integer
