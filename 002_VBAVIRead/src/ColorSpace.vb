@@ -23,12 +23,13 @@ Public Class ColorSpace
         End If
     End Sub
 
-    Public Sub finalize()
+    Protected Overrides Sub Finalize()
         If hModule <> 0 Then
             DLL.Invoke(DLL.GetProcAddress(hModule, "destroyColorSpace"), 0, 0, Nothing, IntPtr.Zero, 0, 0, 0)
             DLL.FreeLibrary(hModule)
             hModule = 0
         End If
+        MyBase.Finalize()
     End Sub
 
     Public Sub yuy2mypix(ByVal src() As Byte, ByVal dest() As Byte, ByVal width As Integer, ByVal height As Integer)

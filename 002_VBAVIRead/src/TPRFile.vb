@@ -18,8 +18,9 @@ Public Class TPRFile
     Public Sub New(ByVal filename As String)
         Me.New()
 
+        Dim reader As BinaryReader = Nothing
         Try
-            Dim reader As BinaryReader = New BinaryReader(New StreamReader(filename).BaseStream)
+            reader = New BinaryReader(New StreamReader(filename).BaseStream)
             Dim mreader As MyIOReader = New MyIOReader(reader)
             If mreader.seekToString("Video.DeinterlaceEx.List") = -1 Then
                 reader.Close()
@@ -53,7 +54,11 @@ Public Class TPRFile
             End If
             frameblklen -= 8
             Dim frameblk As Byte() = New Byte(frameblklen - 1) {}
-            mreader.readToBuffer(frameblk, frameblklen)
+            If mreader.readToBuffer(frameblk, frameblklen) <> frameblklen Then
+                mreader = Nothing
+                reader.Close()
+                Throw New System.Exception("Error in reading file")
+            End If
             ' The last record's index sets the frame count, so the records must end with the
             ' highest frame index; any record beyond it is rejected below.
             Dim lastframe As Integer = DataConverter.readInt32(frameblk, frameblklen - 6)
@@ -114,13 +119,13 @@ Public Class TPRFile
                             patternInfo(2) = -1
                             ' When a running pattern breaks on a gap of 5 or more, or on one
                             ' reaching the end, this output frame gets no script of its own.
-                            If (srcFrameCnt >= 5 Or i + srcFrameCnt >= framecount) Then
+                            If (srcFrameCnt >= 5 Or i + srcFrameCnt + 1 >= framecount) Then
                                 i = i + 1
                                 Continue While
                             End If
                         End If
                         script.sourceFrame = i
-                        If ((srcFrameCnt >= 5) Or (i + srcFrameCnt >= framecount)) Then
+                        If ((srcFrameCnt >= 5) Or (i + srcFrameCnt + 1 >= framecount)) Then
                             script.sequence = "1 0"
                         Else
                             ' Collect four consecutive gaps; srcFrameCnt becomes the offset from i
@@ -284,6 +289,8 @@ Public Class TPRFile
             ' Only IO failures are rewrapped here; the format errors above propagate with their
             ' own message.
             Throw New System.Exception("Error in opening the file")
+        Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Sub
 
