@@ -128,4 +128,41 @@ Public Class PackageTests
         Assert.Empty(TestFiles.answerDialogs(Sub() TestFiles.window().testFile(f)))
         Assert.Equal(viewers + 1, TestFiles.window().MdiChildren.OfType(Of PictureViewer)().Count())
     End Sub
+
+    <Fact>
+    Public Sub SM4LItemPast2GBOpens()
+        ' Item 2 starts at sector 1048576 (2 GB) of a sparse .bin.
+        Dim f As String = TestFiles.write("big.sm4", bin("SM4L", 2, 0L, 0, 1, 3L, 1048576, 1, 2L))
+        Using fs As New FileStream(Path.ChangeExtension(f, ".bin"), FileMode.Create)
+            fs.Write({1, 2, 3}, 0, 3) : fs.Seek(1048576L * 2048, SeekOrigin.Begin) : fs.Write({4, 5}, 0, 2)
+        End Using
+        Assert.Empty(TestFiles.answerDialogs(Sub() TestFiles.window().testFile(f)))
+        Assert.Equal(New Byte() {4, 5}, CType(lastPackage().ListBox1.Items(1), PackageItem).itemData.getRealData())
+    End Sub
+
+    <Fact>
+    Public Sub MpegSystemStreamParses()
+        ' A pack (SCR &H4000, mux rate 3528), a system header with two stream bounds and a video
+        ' packet (PTS &H4000, 10 data bytes); it ends there with no end code.
+        Dim f As String = TestFiles.write("s.mpg", bin(New Byte() {0, 0, 1, &HBA, &H21, 0, 1, &H80, 1, &H80, &H1B, &H91},
+            New Byte() {0, 0, 1, &HBB, 0, 12, &H80, &H1B, &H91, 5, &HE1, &HFF, &HE0, &HE0, &H2E, &HC0, &HC0, &H20},
+            New Byte() {0, 0, 1, &HE0, 0, 15, &H21, 0, 1, &H80, 1}, New Byte(9) {}))
+        Dim w As BaseForm = TestFiles.window()
+        Dim parse = Threading.Tasks.Task.Run(Function() New MPGFile().handleData(f, TestFiles.open(f), w))
+        Assert.True(parse.Wait(10000))
+        Dim mpg As IStreamFile = CType(parse.Result, IStreamFile)
+        Assert.Equal(1, mpg.getCount())
+        Assert.Contains("system_clock_reference: 4000" & vbCrLf & "mux_rate: 3528", mpg.getValue(0))
+        Dim pack As IStreamFile = mpg.parseFile(0)
+        Assert.Contains("Stream 0xC0 STD_buffer_bound_scale=0, STD_buffer_size_bound=32", pack.getValue(0))
+        Assert.Contains("presentation_time_stamp: 4000" & vbCrLf & "Data Length: 10", pack.getValue(1))
+    End Sub
+
+    <Fact>
+    Public Sub TprReaderCountsBytesReadInOffsets()
+        Dim r As New MyIOReader(New BinaryReader(New MemoryStream(System.Text.Encoding.ASCII.GetBytes("xxABCyyyyDEF"))))
+        Assert.Equal(2, r.seekToString("ABC"))
+        r.readToBuffer(New Byte(2) {}, 3)
+        Assert.Equal(9, r.seekToString("DEF"))
+    End Sub
 End Class

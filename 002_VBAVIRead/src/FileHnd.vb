@@ -256,10 +256,10 @@ Friend Class SM4LFile
         Dim count As Integer = DataConverter.readInt32(buf, 4)
         If count <= 0 Then Return Nothing
 
-        Dim fd As FileData
+        Dim fd As FileData, ins As System.IO.BinaryReader
         Try
             name = name.Substring(0, name.LastIndexOf(".")) + ".bin"
-            Dim ins As New System.IO.BinaryReader(New System.IO.FileStream(name, IO.FileMode.Open, IO.FileAccess.Read))
+            ins = New System.IO.BinaryReader(New System.IO.FileStream(name, IO.FileMode.Open, IO.FileAccess.Read))
             fd = New FileData(name, ins, 0, ins.BaseStream.Length)
         Catch ex As Exception
             Return Nothing
@@ -275,11 +275,11 @@ Friend Class SM4LFile
             count -= 1
             data.getRealData(buf, 0, bufo, 16)
             bufo += 16
-            If DataConverter.readInt32(buf, 0) < preOff Then Return Nothing
-            If DataConverter.readInt32(buf, 4) * 2048 < DataConverter.readInt64(buf, 8) Then Return Nothing
+            If DataConverter.readInt32(buf, 0) < preOff Then ins.Close() : Return Nothing
+            If CLng(DataConverter.readInt32(buf, 4)) * 2048 < DataConverter.readInt64(buf, 8) Then ins.Close() : Return Nothing
             Dim item As New PackageItem
             item.name = "FILE" + si.ToString("0000")
-            item.itemData = fd.getPartialData(DataConverter.readInt32(buf, 0) * 2048, DataConverter.readInt64(buf, 8))
+            item.itemData = fd.getPartialData(CLng(DataConverter.readInt32(buf, 0)) * 2048, DataConverter.readInt64(buf, 8))
             pk.add(item)
             si += 1
             preOff = DataConverter.readInt32(buf, 0) + DataConverter.readInt32(buf, 4)

@@ -10,7 +10,7 @@ Friend Class GTBGPKFile
         Dim buffer(63) As Byte
         Dim count As Integer
 
-        Dim fd As FileData
+        Dim fd As FileData, br As System.IO.BinaryReader
 
         Dim offset As Long = 0
 
@@ -24,7 +24,7 @@ Friend Class GTBGPKFile
 
         Try
             name = name.Substring(0, name.LastIndexOf(".")) + ".gpk"
-            Dim br As New System.IO.BinaryReader(New IO.FileStream(name, IO.FileMode.Open, IO.FileAccess.Read))
+            br = New System.IO.BinaryReader(New IO.FileStream(name, IO.FileMode.Open, IO.FileAccess.Read))
             fd = New FileData(name, br, 0, br.BaseStream.Length)
 
         Catch ex As Exception
@@ -75,6 +75,7 @@ Friend Class GTBGPKFile
                 pi.itemData = fd.getPartialData(DataConverter.readInt32(lengData, t * 4) + 64, DataConverter.readInt32(buffer, 2))
                 pf.add(pi)
             Else
+                br.Close()
                 Return Nothing
             End If
             t += 1

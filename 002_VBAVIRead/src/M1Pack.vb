@@ -16,7 +16,7 @@ Friend Class M1Pack
         While pointer < endPointer
             data.getRealData(buf, 0, pointer, 6)
             If DataConverter.readMInt32(buf, 0) = &H1BB Then
-                Dim lab As Byte() = data.getRealData(pointer + 6, DataConverter.readMInt16(buf, 4) - 6)
+                Dim lab As Byte() = data.getRealData(pointer + 6, DataConverter.readMInt16(buf, 4))
                 Dim rate_bound As Integer = (DataConverter.readMInt32(lab, 0) \ 512) And &H3FFFFF
                 Dim audio_bound As Integer = lab(3) \ 4
                 Dim fixed_flag As Integer = (lab(3) \ 2) And 1
@@ -56,7 +56,7 @@ Friend Class M1Pack
                 streamList.Add(item)
                 pointer += DataConverter.readMInt16(buf, 4) + 6
             ElseIf (DataConverter.readMInt32(buf, 0) And &HFFFFFF00) = &H100 And DataConverter.readMInt32(buf, 0) > &H1BB Then
-                Dim lab As Byte() = data.getRealData(pointer + 6, DataConverter.readMInt16(buf, 4) - 6)
+                Dim lab As Byte() = data.getRealData(pointer + 6, DataConverter.readMInt16(buf, 4))
                 i += 1
                 Dim item As New StmFileData
                 item.name = "Packet " + i.ToString
@@ -102,14 +102,14 @@ Friend Class M1Pack
 
                     Dim ptm, dtm As Long
                     If (lab(pointer2) And &HF0) = &H20 Then
-                        ptm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + DataConverter.readMInt16(lab, pointer2 + 3) \ 2
+                        ptm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
                         item.value += "presentation_time_stamp: " + M1PFile.ts2str(ptm) + ControlChars.NewLine
                         pointer2 += 5
                     ElseIf (lab(pointer2) And &HF0) = &H30 Then
-                        ptm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + DataConverter.readMInt16(lab, pointer2 + 3) \ 2
+                        ptm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
                         item.value += "presentation_time_stamp: " + M1PFile.ts2str(ptm) + ControlChars.NewLine
                         pointer2 += 5
-                        dtm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + DataConverter.readMInt16(lab, pointer2 + 3) \ 2
+                        dtm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
                         item.value += "decoding_time_stamp: " + M1PFile.ts2str(dtm) + ControlChars.NewLine
                         pointer2 += 5
                     ElseIf lab(pointer2) = &HF Then

@@ -103,6 +103,7 @@ Public Class M2VHdr
 
             Dim key As Microsoft.Win32.RegistryKey
             key = gkey.OpenSubKey("Matrix", True)
+            gkey.Close()
             Dim i, j As Integer
             i = 0
             j = 0
@@ -135,10 +136,12 @@ Public Class M2VHdr
                     j = j + 1
                 End While
                 If j = 128 Then
+                    key.Close()
                     Return entries(i)
                 End If
                 i = i + 1
             End While
+            key.Close()
             Return ""
         Catch e As Exception
             Return ""
@@ -210,6 +213,8 @@ Public Class M2VHdr
                 i = i + 1
             End While
             key.SetValue(txtMatrixName.Text, matrix)
+            key.Close()
+            gkey.Close()
         Catch e2 As Exception
             MessageBox.Show("Error in saving the name")
             Exit Sub

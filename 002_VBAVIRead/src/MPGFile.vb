@@ -31,16 +31,16 @@ Friend Class M1PFile
                 ' Read SCR and mux rate
                 Dim ph0 As Long = buf(4) And &HE&
                 Dim ph1 As Long = (DataConverter.readMInt16(buf, 5) And &HFFFE&)
-                Dim ph2 As Int32 = (DataConverter.readMInt16(buf, 7)) \ 2
+                Dim ph2 As Int32 = (DataConverter.readMInt16(buf, 7) And &HFFFF) \ 2
                 Dim SCR As Long = ph0 * &H20000000& + ph1 * &H4000& + ph2
-                Dim MRate As Integer = (DataConverter.readMInt32(buf, 8) And &H7FE) \ 2
+                Dim MRate As Integer = (DataConverter.readMInt32(buf, 8) And &H7FFFFE) \ 2
 
                 ' Find number of packets
                 Dim numHeader As Integer = 0
                 Dim numPacket As Integer = 0
                 Do
-
-                    data.getRealData(buf, 0, pos, 6)
+                    ' A short read at the end of the data ends the pack, as any other code does.
+                    If data.getRealData(buf, 0, pos, 6) < 6 Then Array.Clear(buf, 0, 6)
                     If DataConverter.readMInt32(buf, 0) = 443 Then
                         ' system header
                         numHeader += 1

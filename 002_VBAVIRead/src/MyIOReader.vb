@@ -125,6 +125,7 @@ Public Class MyIOReader
             'updating the counters
             res += part
             pos += part
+            filePos += part
             'Checking for a need to read more bytes from file into buffer
             fillBuffer()
         End While
