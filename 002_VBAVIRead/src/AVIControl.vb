@@ -267,10 +267,10 @@ Public Class AVIControl
         ' px-per-character estimate.
         g.DrawString(strsc, scaleFont, fontBrush, scaleWidth - CInt(CDbl(strsc.Length) * 9 / 2), pbMain.Height - fnScaleH + 3)
 
-        ' Round the first label position up to a multiple of the step, e.g. Value 123 with step 50
-        ' gives 150. The loop below adds a step before each tick it draws.
+        ' Round the first label position down to a multiple of the step, e.g. Value 123 with step
+        ' 50 gives 100. The loop below adds a step before each tick it draws, so 150 comes first.
         If scale Mod firstScaleH <> 0 Then
-            scale += firstScaleH - (scale Mod firstScaleH)
+            scale -= scale Mod firstScaleH
         End If
 
         While scale < hsbPosition.Value + hsbPosition.LargeChange

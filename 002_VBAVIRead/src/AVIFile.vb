@@ -98,7 +98,7 @@ Public Class AVIFile
                 ' dwSampleSize bytes; e.g. 176400 / 4 = 44100.
                 If audioList(j).getFormat.wFormatTag = 85 Then
                     strhChunk.dwScale = audioList(j).getFormat.nBlockAlign
-                    strhChunk.dwRate = audioList(j).getFormat.nSamplesPerSec
+                    strhChunk.dwRate = audioList(j).getFormat.nAvgBytesPerSec
                     strhChunk.dwSampleSize = audioList(j).getFormat.nBlockAlign
                     strhChunk.dwLength = CInt(audioList(j).getAudioSize)
                 Else
@@ -470,8 +470,8 @@ Public Class AVIFile
             audio = New AudioStream(CType(strl.findChunk("strf"), RIFFstrfauds).waveformat_extended_tag, frl, False)
             If Not strl.findChunk("strn") Is Nothing Then _
                 audio.setName(CType(strl.findChunk("strn"), RIFFstrn).getString)
-            ' VBR is assumed when the stream header's dwRate is 0.
-            audio.isVBR = CType(strl.findChunk("strh"), RIFFstrh).dwRate = 0
+            ' VBR is assumed when the stream header's dwSampleSize is 0, as the muxer writes it.
+            audio.isVBR = CType(strl.findChunk("strh"), RIFFstrh).dwSampleSize = 0
         End If
         Return audio
     End Function
@@ -667,7 +667,8 @@ Public Class AVIFile
                 End If
                 i += 1
             End While
-            film.dataList = dataList
+            ' A cancelled pass leaves this segment's list as it was.
+            If Not percent.isCancelled Then film.dataList = dataList
 
         Next
         If count <> 0 And Not percent.isCancelled Then
@@ -713,7 +714,7 @@ Public Class AVIFile
                 i += 1
             End While
 
-            film.dataList = dataList
+            If Not percent.isCancelled Then film.dataList = dataList
             j += 1
         End While
 
@@ -722,9 +723,9 @@ Public Class AVIFile
             If CType(hdrl.dataList(i), IRIFFFormat).getRIFFType = "LIST" Then
                 If DataConverter.byte2String(CType(hdrl.dataList(i), RIFFLIST).getSubType, 0, 4) = "strl" Then
                     vsStrh = CType(CType(hdrl.dataList(i), RIFFLIST).findChunk("strh"), RIFFstrh)
-                    ' The rate changes even when no frame fell in the range; the remux below runs
-                    ' only when some were added.
-                    If DataConverter.byte2String(vsStrh.strType, 0, 4) = "vids" Then vsStrh.dwRate *= rate + 1
+                    ' The rate changes even when no frame fell in the range, but not on cancel; the
+                    ' remux below runs only when some were added.
+                    If DataConverter.byte2String(vsStrh.strType, 0, 4) = "vids" And Not percent.isCancelled Then vsStrh.dwRate *= rate + 1
                 End If
             End If
         Next i
@@ -1046,8 +1047,9 @@ Public Class AVIFile
             End If
         Next
         ' Size is 2048 minus the offset's remainder, minus 8 for the JUNK header; e.g. offset 5000
-        ' gives 2048 - 904 - 8 = 1136. A remainder of 0 still gives 2040.
-        CType(chunkList.Item(0), RIFFAVI).dataList.Insert(CType(chunkList.Item(0), RIFFAVI).dataList.IndexOf(s), New RIFFJUNK(CInt(2048 - CType(chunkList.Item(0), RIFFAVI).getBaseOffset(s) Mod 2048 - 8)))
+        ' gives 2048 - 904 - 8 = 1136. A remainder of 0 still gives 2040, and one above 2040, which
+        ' leaves no room for the header, pads on to the boundary after next.
+        CType(chunkList.Item(0), RIFFAVI).dataList.Insert(CType(chunkList.Item(0), RIFFAVI).dataList.IndexOf(s), New RIFFJUNK(CInt((4096 - CType(chunkList.Item(0), RIFFAVI).getBaseOffset(s) Mod 2048 - 8) Mod 2048)))
     End Sub
 
     ''' <summary>
@@ -1185,6 +1187,11 @@ Public Class AVIFile
 
             ' Starting at 8 makes each entry point past its chunk's 8-byte header to the data.
             rebuildIx00(frameList, curAVI, baseVal, 8)
+            ' A stream with no chunk in this segment, e.g. audio that ended earlier, gets an empty one.
+            While frameList.Count < audsBlkAlign.Length
+                frameList.Add(New RIFFix00(frameList.Count)) : CType(frameList(frameList.Count - 1), RIFFix00).qwBaseOffset = baseVal + 12
+                CType(frameList(frameList.Count - 1), RIFFix00).dwChunkId = DataConverter.string2Byte((frameList.Count - 1).ToString("00") + "wb")
+            End While
             For i = 0 To frameList.Count - 1
                 ' clean next pointer
                 CType(frameList(i), RIFFix00).nEntriesInUse = CType(frameList(i), RIFFix00).indexes.Count
@@ -1199,8 +1206,7 @@ Public Class AVIFile
             If CType(hdrl.dataList(i), IRIFFFormat).getRIFFType = "LIST" Then
                 If DataConverter.byte2String(CType(hdrl.dataList(i), RIFFLIST).getSubType, 0, 4) = "strl" Then
                     For sIndex = 0 To chunkList.Count - 1
-                        ' Each segment must hold an ixNN for every strl, with NN the strl's
-                        ' position; a missing one leaves cindx Nothing.
+                        ' Each segment holds an ixNN for every strl, with NN the strl's position.
                         cindx = CType(CType(chunkList(sIndex), RIFFLIST).findChunk("ix" & j.ToString("00")), RIFFix00)
                         baseVal = getBaseOffset(cindx)
                         CType(CType(hdrl.dataList(i), RIFFLIST).dataList(CType(hdrl.dataList(i), RIFFLIST).dataList.Count - 1), RIFFindx).dwChunkId = cindx.dwChunkId
@@ -1209,8 +1215,9 @@ Public Class AVIFile
                         If DataConverter.byte2String(cindx.dwChunkId, 0, 4).Substring(2) = "wb" Then
                             ' The stream number is taken from the first two characters of the
                             ' chunk id. An audio frame count is the entry size divided by that
-                            ' stream's dwSampleSize from audsBlkAlign.
-                            CType(CType(CType(hdrl.dataList(i), RIFFLIST).dataList(CType(hdrl.dataList(i), RIFFLIST).dataList.Count - 1), RIFFindx).indexes(sIndex), IndxData).frameNum = cindx.getEntrySize \ audsBlkAlign(DataConverter.byte2String(cindx.dwChunkId, 0, 2))
+                            ' stream's dwSampleSize from audsBlkAlign; a VBR stream (0) counts
+                            ' one frame per chunk.
+                            CType(CType(CType(hdrl.dataList(i), RIFFLIST).dataList(CType(hdrl.dataList(i), RIFFLIST).dataList.Count - 1), RIFFindx).indexes(sIndex), IndxData).frameNum = If(audsBlkAlign(DataConverter.byte2String(cindx.dwChunkId, 0, 2)) = 0, cindx.nEntriesInUse, cindx.getEntrySize \ audsBlkAlign(DataConverter.byte2String(cindx.dwChunkId, 0, 2)))
                         Else
                             CType(CType(CType(hdrl.dataList(i), RIFFLIST).dataList(CType(hdrl.dataList(i), RIFFLIST).dataList.Count - 1), RIFFindx).indexes(sIndex), IndxData).frameNum = cindx.getEntrySize
                         End If
@@ -1260,7 +1267,8 @@ Public Class AVIFile
                 ' 12.
                 rebuildIx00(ixList, CType(temp, RIFFLIST), baseOffset, j + 12)
             ElseIf temp.getRIFFType().Substring(0, 2) = "ix" Then
-                movi.dataList.RemoveAt(i) : i -= 1
+                ' Old ix chunks are taken out of movi without advancing j, as in rebuildIdx1.
+                movi.dataList.RemoveAt(i) : Continue While
             End If
             ' Offsets advance by the size padded to even; e.g. a 1001-byte chunk moves j by 1002.
             j += DataConverter.uInt2Int(temp.getSize + (temp.getSize And 1))

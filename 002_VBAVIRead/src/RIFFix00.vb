@@ -35,6 +35,7 @@ Public Class RIFFix00
         MyClass.New()
 
         chType = "ix" + streamNum.ToString("00")
+        streamNumber = streamNum
 
         ' pre-defined values
 

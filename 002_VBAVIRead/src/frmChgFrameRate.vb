@@ -20,7 +20,7 @@ Public Class frmChgFrameRate
     Private Sub updRate()
         If Not inited Then Exit Sub
         Try
-            If CInt(txtDenominator.Text) = 0 Or CInt(txtNumerator.Text) = 0 Then
+            If Integer.Parse(txtDenominator.Text) = 0 Or Integer.Parse(txtNumerator.Text) = 0 Then
                 txtFrameRate.Text = "Either one of the field is zero"
                 ' None keeps the dialog open when Ok is pressed; OK lets it close.
                 btnOk.DialogResult = DialogResult.None
@@ -39,7 +39,7 @@ Public Class frmChgFrameRate
         Try
             ' Whether the dialog closes follows the DialogResult updRate last set; this handler
             ' only explains a rejection.
-            If CInt(txtDenominator.Text) = 0 Or CInt(txtNumerator.Text) = 0 Then
+            If Integer.Parse(txtDenominator.Text) = 0 Or Integer.Parse(txtNumerator.Text) = 0 Then
                 MessageBox.Show("Both fields cannot be zero")
             Else
                 btnOk.DialogResult = DialogResult.OK
