@@ -25,6 +25,13 @@ Public Class AudioTests
         Return TestFiles.chunk("RIFF", TestFiles.chunk("fmt ", fmt).Concat(TestFiles.chunk("data", ms.ToArray())).ToArray(), "WAVE")
     End Function
 
+    ''' <summary>16-bit stereo WAV at 44100 Hz with the same value on both channels.</summary>
+    Private Shared Function makeWAV(ByVal values As IEnumerable(Of Integer)) As Byte()
+        Dim data() As Byte = values.SelectMany(Function(v) BitConverter.GetBytes(CShort(v)).Concat(BitConverter.GetBytes(CShort(v)))).ToArray()
+        Dim fmt() As Byte = {1, 0, 2, 0, &H44, &HAC, 0, 0, &H10, &HB1, 2, 0, 4, 0, 16, 0}
+        Return TestFiles.chunk("RIFF", TestFiles.chunk("fmt ", fmt).Concat(TestFiles.chunk("data", data)).ToArray(), "WAVE")
+    End Function
+
     Private Shared Function openWindow(ByVal f As String) As WAVControl
         Dim main As BaseForm = TestFiles.window()
         For Each c As Form In main.MdiChildren
@@ -43,7 +50,7 @@ Public Class AudioTests
         Dim done As New List(Of Form)
         Dim t As New Timer() With {.Interval = 100}
         AddHandler t.Tick, Sub()
-                               Dim f As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Modal)
+                               Dim f As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(x) x.Modal)
                                If f Is Nothing Then Return
                                t.Stop()
                                If f.GetType().Assembly IsNot GetType(WAVControl).Assembly Then
@@ -66,15 +73,16 @@ Public Class AudioTests
         Return seen
     End Function
 
-    Private Shared Sub saveAs(ByVal w As WAVControl, ByVal f As String, ByVal formatIndex As Integer)
-        menu(w, "mnuSaveAs_Click", Sub(d)
+    Private Shared Function saveAs(ByVal w As WAVControl, ByVal f As String, ByVal formatIndex As Integer) As List(Of String)
+        Return menu(w, "mnuSaveAs_Click", Sub(d)
                                        Dim s = DirectCast(d, frmSaveAudio)
                                        s.cboFileFormat.SelectedIndex = formatIndex
                                        s.txtFName.Text = f
                                        s.btnOk.Enabled = True
-                                       s.btnOk.PerformClick()
+                                       ' Clicked after this tick, so a message box of the save is answered too.
+                                       s.BeginInvoke(New MethodInvoker(AddressOf s.btnOk.PerformClick))
                                    End Sub)
-    End Sub
+    End Function
 
     Private Shared Function fullLevel(ByVal d As Form) As Boolean
         Dim l = TryCast(d, frmLevel)
@@ -167,6 +175,54 @@ Public Class AudioTests
         Dim b() As Byte = File.ReadAllBytes(f)
         Assert.Equal(200000, BitConverter.ToInt32(b, 40))
         Assert.Equal(32767, Enumerable.Range(0, 100000).Max(Function(i) Math.Abs(CInt(BitConverter.ToInt16(b, 44 + i * 2)))))
+    End Sub
+
+    <Fact>
+    Public Sub NormalizedSilenceStaysSilent()
+        Dim w As WAVControl = openWindow(TestFiles.write("s.wav", makeWAV(Enumerable.Repeat(0, 1000))))
+        menu(w, "mnuLPCMRead_Click")
+        menu(w, "mnuNormalize_Click", AddressOf fullLevel)
+        menu(w, "mnuLPCM16Write_Click")
+        Dim f As String = TestFiles.write("s_out.wav", New Byte() {})
+        Assert.Empty(saveAs(w, f, 0))
+        Assert.Equal(makeWAV(Enumerable.Repeat(0, 1000)), File.ReadAllBytes(f))
+    End Sub
+
+    <Fact>
+    Public Sub DynamicRangeFiltersForgetAPeakThatLeftTheWindow()
+        ' 1000 loud frames, then quiet ones; the window is 4410 frames, with 441 frames of delay.
+        Dim input() As Byte = makeWAV(Enumerable.Range(0, 10000).Select(Function(i) If(i < 1000, 30000, If(i Mod 2 = 0, 1000, -1000))))
+        Dim last As New List(Of Integer)
+        For Each h As String In {"mnuDRFilter_Click", "mnuDRCFilter_Click"}
+            Dim w As WAVControl = openWindow(TestFiles.write(h & ".wav", input))
+            menu(w, "mnuLPCMRead_Click")
+            menu(w, h, Sub(d)
+                           Dim s = DirectCast(d, frmDRSetting)
+                           s.hsbSTime.Value = s.hsbSTime.Minimum
+                           s.hsbDelay.Value = 441
+                           s.hsbThresholdVolume.Value = Integer.MaxValue \ 2 - s.hsbThresholdVolume.LargeChange + 1
+                           d.DialogResult = DialogResult.OK
+                       End Sub)
+            menu(w, "mnuLPCM16Write_Click")
+            Dim f As String = TestFiles.write(h & "_out.wav", New Byte() {})
+            saveAs(w, f, 0)
+            last.Add(Math.Abs(CInt(BitConverter.ToInt16(File.ReadAllBytes(f), 44 + 8000 * 4))))
+        Next
+        ' The loud frames have left the window at frame 5410: the gain then follows the quiet
+        ' frames' own peak, which lifts them (16868) or, in the control filter, lowers them (53).
+        Assert.InRange(last(0), 16000, 17000)
+        Assert.InRange(last(1), 0, 100)
+    End Sub
+
+    <Fact>
+    Public Sub TrimTakesOnly32BitSamples()
+        Dim w As WAVControl = openWindow(TestFiles.write("t.wav", makeWAV(2000)))
+        Dim trim As Action(Of Form) = Sub(d)
+                                          DirectCast(d, frmTrimSetting).txtSTime.Text = "10"
+                                          DirectCast(d, frmTrimSetting).btnOk.PerformClick()
+                                      End Sub
+        Assert.Equal({"Unsupported format"}, menu(w, "mnuTrim_Click", trim))
+        Assert.Empty(DirectCast(TestFiles.field(w, "theStream"), AudioStream).getFilterList())
     End Sub
 
     <Fact>

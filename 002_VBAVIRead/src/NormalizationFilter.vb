@@ -96,8 +96,8 @@ Public Class NormalizationFilter
             bufferPoint += 4
             ' Gain is desiredVolume over the peak. With a peak of 1,000,000, a desired volume of
             ' 2,000,000,000 and a sample of 500,000, the result is 1,000,000,000, then clamped to
-            ' the Int32 range.
-            temp = CLng((-CLng(val) / maxLevel) * desiredVolume)
+            ' the Int32 range. A silent stream (peak 0) stays silent.
+            temp = If(maxLevel = 0, 0, CLng((-CLng(val) / maxLevel) * desiredVolume))
             If temp > Int32.MaxValue Then
                 val = Int32.MaxValue
             ElseIf temp < Int32.MinValue Then

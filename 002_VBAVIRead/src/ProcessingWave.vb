@@ -24,7 +24,7 @@ Public Class DynamicRangeFilter
         If format.wFormatTag <> 1 Or format.wBitsPerSamples <> 32 Then Throw New Exception("Unhandled formats.")
         ' thresholdVolume must be at least threshold, so input whose peak stays at or below
         ' threshold gets a gain of thresholdVolume/threshold, which is at least 1.
-        If samplingRate <= 0 Or delay < 0 Or threshold < 0 Or thresholdVolume < threshold Then Throw New Exception("Error in input parameters")
+        If samplingRate <= 0 Or delay < 0 Or threshold <= 0 Or thresholdVolume < threshold Then Throw New Exception("Error in input parameters")
 
         srcFormat = format
         ' The output format is a copy of the input format and the output size equals the input
@@ -83,7 +83,8 @@ Public Class DynamicRangeFilter
         Dim max As Long = 0
         Dim maxAddress As Integer = 0
         i = 0
-        location = bufferPtr
+        ' The newest sample is at bufferPtr (addData advances it after the rescan).
+        location = bufferPtr + 1
         Do While (i < goal)
             location = location - 1
             If location < 0 Then
@@ -190,7 +191,7 @@ Public Class DynamicRangeControlFilter
 
     Public Sub New(ByVal percent As IProgressionViewer, ByVal format As WAVEFORMATEX, ByVal size As Long, ByVal samplingRate As Integer, ByVal delay As Integer, ByVal threshold As Integer, ByVal thresholdVolume As Integer)
         If format.wFormatTag <> 1 Or format.wBitsPerSamples <> 32 Then Throw New Exception("Unhandled formats.")
-        If samplingRate <= 0 Or delay < 0 Or threshold < 0 Or thresholdVolume < threshold Then Throw New Exception("Error in input parameters")
+        If samplingRate <= 0 Or delay < 0 Or threshold <= 0 Or thresholdVolume < threshold Then Throw New Exception("Error in input parameters")
 
         srcFormat = format
         destFormat = New WAVEFORMATEX(srcFormat.getBytes, 0, srcFormat.getSize)
@@ -240,9 +241,9 @@ Public Class DynamicRangeControlFilter
         Dim max As Long = 0
         Dim maxAddress As Integer = 0
         i = 0
-        ' This scan walks forward from the write slot, so it covers the nChannels*samplingRate
-        ' oldest samples in the buffer.
-        location = bufferPtr - 1
+        ' This scan walks forward over the nChannels*samplingRate newest samples, ending at the
+        ' write slot that holds the newest one.
+        location = bufferPtr - goal + dataBuffer.Length
         Do While (i < goal)
             location = location + 1
             If location >= dataBuffer.Length Then

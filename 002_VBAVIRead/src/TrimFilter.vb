@@ -18,14 +18,13 @@ Public Class TrimFilter
         Me.eTime = eTime
         srcFormat = stm.getFormat()
         If srcFormat.wFormatTag <> 1 _
-       And srcFormat.wFormatTag <> &H55 _
-       And srcFormat.wFormatTag <> &H50 _
-       And srcFormat.wFormatTag <> &H2000 Then
+       Or srcFormat.wBitsPerSamples <> 32 Then
 
             Throw New System.Exception("Unsupported format")
         End If
         destFormat = New WAVEFORMATEX(srcFormat.getBytes(), 0, srcFormat.getSize())
         srcSize = stm.getFilteredDataSize()
+        destSize = srcSize
         ' One history slot per channel; interleaved samples cycle through the slots.
         ReDim buffer(srcFormat.nChannels - 1)
 

@@ -88,10 +88,11 @@ Partial Public Class WAVFile
         ' through Me.reader.
         If Me.fName = fileName Then Throw New System.Exception("Cannot write to original file in current version.")
         percent.resetPercentage("Saving...", System.Drawing.Color.Khaki)
+        Dim writer As System.IO.BinaryWriter = Nothing
         Try
             Dim i As Int32
             ' StreamWriter creates the file or truncates an existing one.
-            Dim writer As New System.IO.BinaryWriter(New System.IO.StreamWriter(fileName).BaseStream)
+            writer = New System.IO.BinaryWriter(New System.IO.StreamWriter(fileName).BaseStream)
             percent.changePercentage(0, getFileSize)
             i = 0
             ' Cancellation is checked between chunks, so a cancelled save leaves a partly written
@@ -103,6 +104,7 @@ Partial Public Class WAVFile
             End While
             writer.Close()
         Catch e As System.Exception
+            If writer IsNot Nothing Then writer.Close()
             Throw New System.Exception("Error in writing destination file")
         End Try
     End Sub

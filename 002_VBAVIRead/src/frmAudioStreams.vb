@@ -90,8 +90,9 @@ Public Class frmAudioStreams
 
     Private Sub readFile(ByVal fname As String)
         Dim header(511) As Byte
+        Dim reader As BinaryReader = Nothing
         Try
-            Dim reader As New BinaryReader((New StreamReader(fname)).BaseStream)
+            reader = New BinaryReader((New StreamReader(fname)).BaseStream)
             ' The first 512 bytes are read once and given to each format test. A shorter file
             ' leaves the rest of the header as zeros.
             reader.Read(header, 0, header.Length)
@@ -152,9 +153,10 @@ Public Class frmAudioStreams
                 reader.Close()
             End If
         Catch e As Exception
-            ' Any exception while probing or parsing only closes the progress view. The file is
-            ' skipped without a message.
+            ' Any exception while probing or parsing closes the progress view and the file. The
+            ' file is skipped without a message.
             percent.close()
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Sub
 

@@ -52,13 +52,13 @@ Public Class frmSaveAudio
                 End Try
             Case 1 ' raw
                 Dim lst As ArrayList = theStream.getDataList
+                Dim bw As BinaryWriter = Nothing
 
                 Try
                     Dim totalSize As Long = 0
                     Dim i As Integer = 0
 
                     Dim fstm As Stream
-                    Dim bw As BinaryWriter
 
                     fstm = (New StreamWriter(txtFName.Text)).BaseStream
                     bw = New BinaryWriter(fstm)
@@ -84,6 +84,7 @@ Public Class frmSaveAudio
                     End While
                     bw.Close()
                 Catch ex As Exception
+                    If bw IsNot Nothing Then bw.Close()
                     System.Windows.Forms.MessageBox.Show(ex.Message)
                 End Try
         End Select
