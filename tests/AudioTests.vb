@@ -216,7 +216,7 @@ Public Class AudioTests
 
     <Fact>
     Public Sub TrimTakesOnly32BitSamples()
-        Dim w As WAVControl = openWindow(TestFiles.write("t.wav", makeWAV(2000)))
+        Dim w As WAVControl = openWindow(TestFiles.write("trim.wav", makeWAV(2000)))
         Dim trim As Action(Of Form) = Sub(d)
                                           DirectCast(d, frmTrimSetting).txtSTime.Text = "10"
                                           DirectCast(d, frmTrimSetting).btnOk.PerformClick()
