@@ -174,7 +174,8 @@ Public Class BaseForm
     ''' <summary>
     ''' Sniffs the first &amp;H200 bytes and opens the first viewer whose check accepts them, so the
     ''' order of the checks decides between formats that could both match. Returns True when no
-    ''' viewer was opened, because of an unknown format or a parse error.
+    ''' viewer keeps the data: none was opened, because of an unknown format or a parse error, or
+    ''' the AVI, WAV or LIME viewer opened the file again by name.
     ''' </summary>
     Public Function testStream(ByVal fname As String, ByVal data As IStreamData) As Boolean
         Try
@@ -190,10 +191,12 @@ Public Class BaseForm
                     If Not frm.toClose Then frm.MdiParent = Me
                     frm.Show()
                 End If
+                Return True
             ElseIf WAVControl.support(buf) Then
                 Dim frm As New WAVControl(fname)
                 If Not frm.toClose Then frm.MdiParent = Me
                 frm.Show()
+                Return True
             ElseIf LimeFile.isThisSupported(buf, 0) Then
                 Dim accd As New LimeFile(fname, Me)
                 Dim aux(0) As AudioStream
@@ -202,6 +205,7 @@ Public Class BaseForm
                 AVIRead.percent.close()
                 If Not frm.toClose Then frm.MdiParent = Me
                 frm.Show()
+                Return True
             ElseIf DTSFile.isThisSupported(buf, 0) Then
                 Dim frm As New WAVControl(fname, New DTSFile(data, Me).getAudioStream(0))
                 AVIRead.percent.close()
@@ -297,10 +301,9 @@ Public Class BaseForm
             Dim obj As New StreamReader(base)
             fname = New BinaryReader(obj.BaseStream)
             Dim data As New FileData(fname, 0, fname.BaseStream.Length)
-            Dim buf() As Byte = data.getRealData(0, &H200)
-            ' The reader is closed when no viewer was opened, or when the AVI, WAV or LIME viewer
-            ' opened the file again by name; otherwise it stays open behind the FileData passed on.
-            If testStream(base, data) Or AVIControl.support(buf) Or WAVControl.support(buf) Or LimeFile.isThisSupported(buf, 0) Then
+            ' The reader is closed when no viewer keeps the data; otherwise it stays open behind
+            ' the FileData passed on.
+            If testStream(base, data) Then
                 fname.Close()
             End If
         Catch ex As IOException
