@@ -15,19 +15,12 @@ Public Class AudioTests
 
     ''' <summary>16-bit stereo WAV: a soft square wave on the left, a loud one on the right.</summary>
     Private Shared Function makeWAV(ByVal samples As Integer) As Byte()
-        Dim ms As New MemoryStream()
-        Dim w As New BinaryWriter(ms)
-        For i As Integer = 0 To samples - 1
-            w.Write(CShort(If(i Mod 20 < 10, 1000, -1000)))
-            w.Write(CShort(If(i Mod 8 < 4, 30000, -20000)))
-        Next
-        Dim fmt() As Byte = {1, 0, 2, 0, &H44, &HAC, 0, 0, &H10, &HB1, 2, 0, 4, 0, 16, 0}
-        Return TestFiles.chunk("RIFF", TestFiles.chunk("fmt ", fmt).Concat(TestFiles.chunk("data", ms.ToArray())).ToArray(), "WAVE")
+        Return makeWAV(Enumerable.Range(0, samples).SelectMany(Function(i) {If(i Mod 20 < 10, 1000, -1000), If(i Mod 8 < 4, 30000, -20000)}))
     End Function
 
-    ''' <summary>16-bit stereo WAV at 44100 Hz with the same value on both channels.</summary>
+    ''' <summary>16-bit stereo WAV at 44100 Hz of these values, left and right in turn.</summary>
     Private Shared Function makeWAV(ByVal values As IEnumerable(Of Integer)) As Byte()
-        Dim data() As Byte = values.SelectMany(Function(v) BitConverter.GetBytes(CShort(v)).Concat(BitConverter.GetBytes(CShort(v)))).ToArray()
+        Dim data() As Byte = values.SelectMany(Function(v) BitConverter.GetBytes(CShort(v))).ToArray()
         Dim fmt() As Byte = {1, 0, 2, 0, &H44, &HAC, 0, 0, &H10, &HB1, 2, 0, 4, 0, 16, 0}
         Return TestFiles.chunk("RIFF", TestFiles.chunk("fmt ", fmt).Concat(TestFiles.chunk("data", data)).ToArray(), "WAVE")
     End Function
@@ -179,19 +172,19 @@ Public Class AudioTests
 
     <Fact>
     Public Sub NormalizedSilenceStaysSilent()
-        Dim w As WAVControl = openWindow(TestFiles.write("s.wav", makeWAV(Enumerable.Repeat(0, 1000))))
+        Dim w As WAVControl = openWindow(TestFiles.write("s.wav", makeWAV(Enumerable.Repeat(0, 2000))))
         menu(w, "mnuLPCMRead_Click")
         menu(w, "mnuNormalize_Click", AddressOf fullLevel)
         menu(w, "mnuLPCM16Write_Click")
         Dim f As String = TestFiles.write("s_out.wav", New Byte() {})
         Assert.Empty(saveAs(w, f, 0))
-        Assert.Equal(makeWAV(Enumerable.Repeat(0, 1000)), File.ReadAllBytes(f))
+        Assert.Equal(makeWAV(Enumerable.Repeat(0, 2000)), File.ReadAllBytes(f))
     End Sub
 
     <Fact>
     Public Sub DynamicRangeFiltersForgetAPeakThatLeftTheWindow()
         ' 1000 loud frames, then quiet ones; the window is 4410 frames, with 441 frames of delay.
-        Dim input() As Byte = makeWAV(Enumerable.Range(0, 10000).Select(Function(i) If(i < 1000, 30000, If(i Mod 2 = 0, 1000, -1000))))
+        Dim input() As Byte = makeWAV(Enumerable.Range(0, 10000).SelectMany(Function(i) Enumerable.Repeat(If(i < 1000, 30000, If(i Mod 2 = 0, 1000, -1000)), 2)))
         Dim last As New List(Of Integer)
         For Each h As String In {"mnuDRFilter_Click", "mnuDRCFilter_Click"}
             Dim w As WAVControl = openWindow(TestFiles.write(h & ".wav", input))
