@@ -61,10 +61,9 @@ Public Class AudioStream
         Dim data As IStreamData
         Dim byteStart, byteEnd As Long
         Dim accSize As Long = 0
-        Dim i, j, m As Integer
-        Dim s1, s2, s3, s4 As Long
-        Dim tmp, tmp2 As Integer
-        Dim sample As Long
+        Dim i, m As Integer
+        Dim s1 As Long
+        Dim high As Integer
         Dim outData() As Byte
         Dim sampleInt32 As Integer
         ' The chunks hold the data from before the filters, so they are read in the first filter's
@@ -82,20 +81,20 @@ Public Class AudioStream
             'Searching for data container & offset
             accSize = 0
             'Binary search
-            m = 0 : tmp = 0
-            ' After the loop tmp2 is the last index whose start offset is not above byteStart, or -1
+            m = 0
+            ' After the loop high is the last index whose start offset is not above byteStart, or -1
             ' when there is none.
-            tmp2 = dataOfst.Length - 1
-            While (m <= tmp2)
-                i = (m + tmp2) \ 2
+            high = dataOfst.Length - 1
+            While (m <= high)
+                i = (m + high) \ 2
                 If (dataOfst(i) <= byteStart) Then
                     m = i + 1
                 Else
-                    tmp2 = i - 1
+                    high = i - 1
                 End If
             End While
-            If (tmp2 < 0) Then tmp2 = 0
-            m = tmp2
+            If (high < 0) Then high = 0
+            m = high
             'Going forward
             accSize = dataOfst(m)
             While (m < dataList.Count)
@@ -139,10 +138,10 @@ Public Class AudioStream
                             Case 20
                                 tmpSample = DataConverter.readInt24(srcData, i + channelNum * 3) * 256
                         End Select
-                        If (tmpSample > 2147483647) Then
-                            sampleInt32 = 2147483647
-                        ElseIf (tmpSample < -2147483648) Then
-                            sampleInt32 = -2147483648
+                        If (tmpSample > Integer.MaxValue) Then
+                            sampleInt32 = Integer.MaxValue
+                        ElseIf (tmpSample < Integer.MinValue) Then
+                            sampleInt32 = Integer.MinValue
                         Else
                             sampleInt32 = tmpSample
                         End If
@@ -201,13 +200,11 @@ Public Class AudioStream
     Public Function getFilteredData(ByVal offset As Long, ByVal size As Integer) As Byte()
         Dim dataSize As Long
         Dim i As Integer = 0
-        Dim srcData, aud As Byte()
+        Dim aud As Byte()
         Dim accSize As Long
         Dim data As IStreamData
         Dim byteStart, byteEnd As Long
         Dim outDataList, tmpData As Byte()
-        Dim byteCount As Integer
-        Dim mappingOfst, mappingSize As Long
         Dim audChunk As IStreamData
         Dim audByteStart, audByteEnd As Long
         Dim ratio As Double
@@ -300,7 +297,6 @@ Public Class AudioStream
     ''' none (tag 0) is dropped.
     ''' </summary>
     Public Sub initGettingAudio(ByVal stmNum As Integer, ByVal percent As IProgressionViewer)
-        Dim frame As MP2frame
         Dim i As Integer
         Dim buffer As Byte()
         audPointer = 0
@@ -348,25 +344,25 @@ Public Class AudioStream
             End If
         ElseIf (format.wFormatTag = &H2001 Or format.wFormatTag = &H190) Then
             'DTS
-            Dim dtsf1 As IStreamData = dataList.Item(0)
-            Dim dtsf2 As DTSsyncframe
+            Dim firstChunk As IStreamData = dataList.Item(0)
+            Dim syncFrame As DTSsyncframe
             ' DirectCast throws when chunk 0 is not a DTSsyncframe; the Catch then scans chunk 0
             ' byte by byte for a sync word and reads the header there.
             Try
-                dtsf2 = DirectCast(dataList.Item(0), DTSsyncframe)
+                syncFrame = DirectCast(dataList.Item(0), DTSsyncframe)
             Catch ex As Exception
                 i = 0
-                While (i < dtsf1.getSize())
-                    buffer = dtsf1.getRealData(i, 16)
+                While (i < firstChunk.getSize())
+                    buffer = firstChunk.getRealData(i, 16)
                     If (DTSsyncframe.isDTSFrame(buffer, 0)) Then
                         Exit While
                     End If
                     i = i + 1
                 End While
-                dtsf2 = New DTSsyncframe(dtsf1.getRealData(i, 16), dtsf1, i)
+                syncFrame = New DTSsyncframe(firstChunk.getRealData(i, 16), firstChunk, i)
             End Try
             ' Samples per DTS frame: (nblks + 1) blocks of 32, e.g. nblks 15 gives 512.
-            dtsnblks = (dtsf2.nblks + 1) * 32
+            dtsnblks = (syncFrame.nblks + 1) * 32
         ElseIf (format.wFormatTag <> &H50 And format.wFormatTag <> &H55) Then
             'Frame based indicate that the data is totally organized by its format,
             isFramePacked = False
