@@ -149,15 +149,12 @@ Public Class AC3File
     ''' or when cancelled.
     ''' </summary>
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal percent As IProgressionViewer) As IFile Implements IFileHandler.handleData
-        Dim tmp As Byte
-        Dim tmp1 As Byte
-        Dim tmp2 As Byte
         Dim buffer() As Byte
-        Dim frameSize As Integer
+        Dim crc1 As Integer
         Dim currentFrame As IStreamData
         Dim audioStream As AudioStream
-        Dim bsid As Integer
-        Dim fscod As Byte, frmsizecod As Byte, bsidField As Byte, bsmod As Byte, acmod As Byte
+        Dim syncWord As Integer
+        Dim fscod As Byte, frmsizecod As Byte, bsid As Byte, bsmod As Byte, acmod As Byte
         Dim lfeon As Boolean
 
         ' This local list shadows the frameList field. Frames found here go only into the returned
@@ -187,11 +184,11 @@ Public Class AC3File
             ' 38-entry tables. If either check fails the data counts as no frame and the scan
             ' moves one byte.
             If DataConverter.readInt16(buffer, 0) = &H770B AndAlso (buffer(4) And &HC0) <> &HC0 AndAlso (buffer(4) And &H3F) < frameSize48.Length Then   ' 30475 = 0x770B
-                bsid = DataConverter.readInt16(buffer, 0)
-                frameSize = DataConverter.readInt16(buffer, 2)
+                syncWord = DataConverter.readInt16(buffer, 0)
+                crc1 = DataConverter.readInt16(buffer, 2)
                 fscod = (buffer(4) And &HC0) \ &H40
                 frmsizecod = (buffer(4) And &H3F)
-                bsidField = (buffer(5) And &HF8) \ 8
+                bsid = (buffer(5) And &HF8) \ 8
                 bsmod = (buffer(5) And &H7)
                 acmod = (buffer(6) And &HE0) \ &H20
 
@@ -215,7 +212,7 @@ Public Class AC3File
                     Case 5, 7
                         lfeon = (buffer(6) And &H1) <> 0
                 End Select
-                If bsid <> &H770B Then
+                If syncWord <> &H770B Then
                     Return Nothing
                 End If
                 frameList.Add(currentFrame)

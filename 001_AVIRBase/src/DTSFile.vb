@@ -160,7 +160,7 @@ Public Class DTSFile
         Dim buffer(15) As Byte
         Dim i As Long = 0
 
-        Dim channel_arr, audchannels, sample_rate, format_bitsize As Byte
+        Dim channel_arr, sample_rate, rate As Byte
         Dim fsize As Integer
         Dim frameList As New ArrayList
         format = New WAVEFORMATEX
@@ -198,7 +198,7 @@ Public Class DTSFile
             fsize = (buffer(5) And &H3) * &H1000 + (buffer(6) * 16) + ((buffer(7) And &HF0) \ 16)
             channel_arr = (buffer(7) And &HF) * 4 + ((buffer(8) And &HC0) \ 64)
             sample_rate = (buffer(8) And &H3C) \ 4
-            format_bitsize = (buffer(8) And &H3) * 8 + ((buffer(9) And &HE0) \ 32)
+            rate = (buffer(8) And &H3) * 8 + ((buffer(9) And &HE0) \ 32)
             ExtAudioID = (buffer(10) And &HE0) \ 32
             ExtAudio = (buffer(10) And &H10) \ 16
             lfe = (buffer(10) And &H6) \ &H2
