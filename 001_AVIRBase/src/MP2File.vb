@@ -78,7 +78,7 @@ Public Class MP2File
                     format.nSamplesPerSec = 32000
             End Select
             ' From the first frame's bitrate; e.g. index 8 is 128 kbit/s, 16000 bytes per second.
-            format.nAvgBytesPerSec = (MP2frame.bitrateL2(CInt(frame.bitrate_index)) * 1000) \ 8
+            format.nAvgBytesPerSec = (MP2frame.bitrateL2(frame.bitrate_index) * 1000) \ 8
             format.nBlockAlign = 1
             format.wBitsPerSamples = 0
             format.cbSize = 12
@@ -128,7 +128,7 @@ Public Class MP2File
         Dim i As Long = 0
         Dim buffer(4) As Byte
         Dim bitrate_index As Byte
-        Dim sampling_fnet As Byte
+        Dim sampling_frequency As Byte
         Dim padding_bit As Byte
         Dim channel_mode As Byte
 
@@ -149,16 +149,16 @@ Public Class MP2File
             Else
                 If (MP2frame.isFrameHeader(buffer) = True) Then
                     bitrate_index = (buffer(2) And &HF0) \ &H10
-                    sampling_fnet = (buffer(2) And &HC) \ &H4
+                    sampling_frequency = (buffer(2) And &HC) \ &H4
                     padding_bit = (buffer(2) And &H2) \ &H2
                     channel_mode = (buffer(3) And &HC0) \ &H40
-                    If (sampling_fnet = 0) Then
+                    If (sampling_frequency = 0) Then
                         ' 144 × kbit/s ÷ kHz bytes; e.g. 128 kbit/s at 48 kHz is 384, at 44.1 kHz
                         ' floor(417.96) = 417. padding_bit is added only at 44.1 kHz.
                         frameLength = Math.Floor(144 * bitrateL2(bitrate_index) / 44.1) + padding_bit
-                    ElseIf (sampling_fnet = 1) Then
+                    ElseIf (sampling_frequency = 1) Then
                         frameLength = (144 * bitrateL2(bitrate_index)) \ 48
-                    ElseIf (sampling_fnet = 2) Then
+                    ElseIf (sampling_frequency = 2) Then
                         frameLength = (144 * bitrateL2(bitrate_index)) \ 32
                     End If
                     ' Plain slices here, not MP2frame objects as in parseStreamData.
@@ -187,7 +187,7 @@ Public Class MP2File
                 Case 3
                     format.nChannels = 1
             End Select
-            Select Case (sampling_fnet)
+            Select Case (sampling_frequency)
                 Case 0
                     format.nSamplesPerSec = 44100
                 Case 1

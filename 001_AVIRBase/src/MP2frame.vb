@@ -29,9 +29,9 @@ Public Class MP2frame
             ' e.g. 192 kbit/s at 44.1 kHz: floor(626.9) = 626, plus padding.
             frameLength = Math.Floor(144 * bitrateL2(bitrate_index) / 44.1) + padding_bit
         ElseIf (sampling_frequency = 1) Then
-            frameLength = (144 * bitrateL2(bitrate_index)) \ CInt(48)
+            frameLength = (144 * bitrateL2(bitrate_index)) \ 48
         ElseIf (sampling_frequency = 2) Then
-            frameLength = (144 * bitrateL2(bitrate_index)) \ CInt(32)
+            frameLength = (144 * bitrateL2(bitrate_index)) \ 32
         End If
         Me.data = data.getPartialData(offset, frameLength)
     End Sub

@@ -119,7 +119,7 @@ Public Class MP3File
     ''' parsed, and frameList is Nothing after the parameterless constructor.
     ''' </summary>
     Public Function getAudioStream(ByVal index As Integer) As AudioStream Implements IAudioFile.getAudioStream
-        Dim a As New ArrayList
+        Dim frames As New ArrayList
         Dim i As Integer = 0
         Dim frameSize As Long
         Dim vbr As Boolean = False
@@ -128,7 +128,7 @@ Public Class MP3File
         ' VBR means any frame size differs from the first; at 44.1 kHz the one-byte difference
         ' from bit 1 is enough.
         While i < frameList.Count
-            a.Add(frameList(i))
+            frames.Add(frameList(i))
             If vbr = False Then
                 If CType(frameList(i), IStreamData).getSize <> frameSize Then
                     vbr = True
@@ -136,9 +136,9 @@ Public Class MP3File
             End If
             i += 1
         End While
-        Dim asx As New AudioStream(format, a, True)
-        asx.isVBR = vbr
-        Return asx
+        Dim aud As New AudioStream(format, frames, True)
+        aud.isVBR = vbr
+        Return aud
     End Function
 
     Public Function getAudioStreamCount() As Integer Implements IAudioFile.getAudioStreamCount
@@ -240,14 +240,14 @@ Public Class MP3File
         DataConverter.writeInt16(format.other, 10, 0)
         format.size = 30
 
-        Dim a As New ArrayList
+        Dim frames As New ArrayList
         count = 0
         Dim frameSize As Long
         Dim vbr As Boolean = False
         frameSize = CType(frameList(0), IStreamData).getSize
 
         While count < frameList.Count
-            a.Add(frameList(count))
+            frames.Add(frameList(count))
             If vbr = False Then
                 If CType(frameList(count), IStreamData).getSize <> frameSize Then
                     vbr = True
@@ -255,9 +255,9 @@ Public Class MP3File
             End If
             count += 1
         End While
-        Dim asx As New AudioStream(format, a, True)
-        asx.isVBR = vbr
-        Return asx
+        Dim aud As New AudioStream(format, frames, True)
+        aud.isVBR = vbr
+        Return aud
     End Function
 
 End Class
