@@ -230,8 +230,8 @@ Friend Class DataConverter
 
     Public Shared Function string2Byte(ByVal str As String, ByVal codePage As Integer) As Byte()
 
-        Dim sjis As System.Text.Encoding = System.Text.Encoding.GetEncoding(codePage)
-        Dim b As Byte() = sjis.GetBytes(str)
+        Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding(codePage)
+        Dim b As Byte() = enc.GetBytes(str)
         Dim dest() As Byte = New Byte((b.Length)) {}
 
         copyBytes(b, 0, dest, 0, b.Length)
@@ -242,7 +242,7 @@ Friend Class DataConverter
     Public Shared Function byte2String(ByVal buff() As Byte, ByVal offset As Integer, ByVal size As Integer, ByVal codePage As Integer) As String
         Dim i As Integer
 
-        Dim sjis As System.Text.Encoding = System.Text.Encoding.GetEncoding(codePage)
+        Dim enc As System.Text.Encoding = System.Text.Encoding.GetEncoding(codePage)
         While (i < size)
             If buff(i + offset) = 0 Then
                 size = i
@@ -250,9 +250,8 @@ Friend Class DataConverter
             End If
             i += 1
         End While
-        Dim tmpChars() As Char = sjis.GetChars(buff, offset, size)
-        Dim ret As New String(tmpChars)
-        Return ret
+        Dim tmpChars() As Char = enc.GetChars(buff, offset, size)
+        Return New String(tmpChars)
     End Function
 
     Public Shared Function uString2Byte(ByVal str As String) As Byte()
@@ -452,22 +451,22 @@ Friend Class DataConverter
     End Function
 
     Public Shared Function hex2int(ByVal value As String) As Integer
-        Dim intof As Integer, result As Integer
+        Dim pos As Integer, result As Integer
 
         If value.Length > 8 Then Return 0
         value = value.ToUpper
-        intof = 0
+        pos = 0
         result = 0
         If value.Length = 8 Then
-            intof = 1
+            pos = 1
             result = hex2int(value.Chars(0))
             If result >= 8 Then
                 result = result - &H10
             End If
         End If
-        While intof < value.Length
-            result = result * &H10 + hex2int(value.Chars(intof))
-            intof += 1
+        While pos < value.Length
+            result = result * &H10 + hex2int(value.Chars(pos))
+            pos += 1
         End While
         Return result
     End Function

@@ -65,7 +65,6 @@ Public Class StreamDataList
         Dim tmpOffset As Long = 0
         Dim ptr As IStreamData
         Dim i As Integer
-        Dim tmpLength As Long = length
         Dim savePtr As Integer
         Dim saveBase As Long
         Dim ret(CInt(length - 1)) As Byte
@@ -149,7 +148,6 @@ Public Class StreamDataList
         Dim tmpOffset As Long = 0
         Dim ptr As IStreamData
         Dim i As Integer
-        Dim tmpLength As Long = length
         Dim savePtr As Integer
         Dim saveBase As Long
         Dim ret As New StreamDataList
