@@ -22,8 +22,8 @@ Public Class AudioStream
     ''' Index of the next frame getAudioToOffset will hand out; initGettingAudio sets it back to 0.
     ''' </summary>
     Private framePtr As Integer
-    Private ac3fSize, ac3fofst As Double
-    Private dtsnblks As Integer
+    Private ac3FrameRate, ac3fofst As Double
+    Private dtsFrameSamples As Integer
 
     Public Sub New(ByVal format As WAVEFORMATEX, ByVal dataList As ArrayList, ByVal isFrameBase As Boolean)
         Me.format = New WAVEFORMATEX(format.getBytes(), 0, format.getSize)
@@ -330,14 +330,14 @@ Public Class AudioStream
             If (dataList.Count < 2) Then
                 'The worst case
                 'Assume: all audio frame are similar in sizes
-                ac3fSize = format.nAvgBytesPerSec / DirectCast(dataList.Item(0), IStreamData).getSize
+                ac3FrameRate = format.nAvgBytesPerSec / DirectCast(dataList.Item(0), IStreamData).getSize
                 ac3fofst = 0
             Else
                 If (DirectCast(dataList.Item(0), IStreamData).getSize = DirectCast(dataList.Item(1), IStreamData).getSize) Then
-                    ac3fSize = format.nAvgBytesPerSec / DirectCast(dataList.Item(0), IStreamData).getSize
+                    ac3FrameRate = format.nAvgBytesPerSec / DirectCast(dataList.Item(0), IStreamData).getSize
                     ac3fofst = 0
                 Else
-                    ac3fSize = format.nAvgBytesPerSec / DirectCast(dataList.Item(1), IStreamData).getSize
+                    ac3FrameRate = format.nAvgBytesPerSec / DirectCast(dataList.Item(1), IStreamData).getSize
                     ac3fofst = format.nAvgBytesPerSec / (DirectCast(dataList.Item(1), IStreamData).getSize - DirectCast(dataList.Item(0), IStreamData).getSize)
                     If (ac3fofst > 0) Then ac3fofst = 0
                 End If
@@ -362,7 +362,7 @@ Public Class AudioStream
                 syncFrame = New DTSsyncframe(firstChunk.getRealData(i, 16), firstChunk, i)
             End Try
             ' Samples per DTS frame: (nblks + 1) blocks of 32, e.g. nblks 15 gives 512.
-            dtsnblks = (syncFrame.nblks + 1) * 32
+            dtsFrameSamples = (syncFrame.nblks + 1) * 32
         ElseIf (format.wFormatTag <> &H50 And format.wFormatTag <> &H55) Then
             'Frame based indicate that the data is totally organized by its format,
             isFramePacked = False
@@ -394,9 +394,9 @@ Public Class AudioStream
                 ElseIf (format.wFormatTag = &H50) Then
                     endSample = Math.Min(Math.Ceiling((format.nSamplesPerSec / 144 / 8) * offset), dataList.Count)
                 ElseIf (format.wFormatTag = &H2001 Or format.wFormatTag = &H190) Then
-                    endSample = Math.Min(Math.Ceiling((format.nSamplesPerSec / dtsnblks) * offset), dataList.Count)
+                    endSample = Math.Min(Math.Ceiling((format.nSamplesPerSec / dtsFrameSamples) * offset), dataList.Count)
                 ElseIf (format.wFormatTag = &H2000) Then
-                    endSample = Math.Min(CInt(Math.Ceiling(ac3fSize * offset) - ac3fofst), dataList.Count)
+                    endSample = Math.Min(CInt(Math.Ceiling(ac3FrameRate * offset) - ac3fofst), dataList.Count)
                 End If
 
                 ReDim stmOutput(endSample - framePtr - 1)
