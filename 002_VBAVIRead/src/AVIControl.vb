@@ -321,7 +321,6 @@ Public Class AVIControl
 
     Private Sub updScale()
         If Not init Then Exit Sub
-        Dim avih As RIFFavih = CType(theFile.findChunk("avih"), RIFFavih)
 
         Dim maxFrm As Double
 
@@ -709,7 +708,6 @@ Public Class AVIControl
     End Sub
 
     Private Sub mnuInfoChunk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuInfoChunk.Click
-        Dim infoList As RIFFLIST = theFile.getInfoChunk
         Dim tmp As New frmInfoChunk(theFile.getInfoChunk)
         If tmp.ShowDialog(Me) = DialogResult.OK Then
             theFile.changeInfoChunk(tmp.infoList)

@@ -1077,7 +1077,6 @@ Public Class AVIFile
     ''' </summary>
     Public Sub recountFrames()
         Dim avih As RIFFavih = CType(findChunk("avih"), RIFFavih)
-        Dim i As Integer = 0
         Dim dmlh As RIFFdmlh = CType(findChunk("dmlh"), RIFFdmlh)
         Dim stmHeader As New ArrayList                    'sort by stream ID
         Dim temp As IRIFFFormat, hdrl As RIFFLIST, j As Integer, k As Integer, avi As RIFFLIST

@@ -343,7 +343,6 @@ Public Class RIFFvpar
 
     Public Sub readHeader(ByVal buffer() As Byte, ByVal offset As Integer)
         If isThisChunk(buffer, offset) Then
-            Dim size As Integer = DataConverter.readInt32(buffer, offset + 4)
             cropTop = DataConverter.readInt16(buffer, offset + 8)
             cropBottom = DataConverter.readInt16(buffer, offset + 10)
             cropLeft = DataConverter.readInt16(buffer, offset + 12)

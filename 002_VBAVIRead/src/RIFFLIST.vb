@@ -183,11 +183,9 @@ Public Class RIFFLIST
 
     Private Sub readIx00(ByVal ix01 As RIFFix00)
         Dim i, j As Integer
-        Dim [cType] As String
         Dim data As IRIFFFormat
 
         i = 0
-        [cType] = DataConverter.byte2String(ix01.dwChunkId, 0, 4)
         j = 0
         Do While i < dataList.Count And j < ix01.indexes.Count
             data = DirectCast(dataList.Item(i), IRIFFFormat)
@@ -262,7 +260,6 @@ Public Class RIFFLIST
     Public Sub readIdx1(ByVal percent As IProgressionViewer, ByVal idx1 As RIFFidx1)
         Dim data As IRIFFFormat
         Dim i, j, [cType] As Integer
-        Dim idx As IDX1Data
 
         If idx1 Is Nothing Then Return
 
