@@ -146,8 +146,7 @@ Public Class AVIControl
             pbMain.Height = hsbPosition.Top
             pbMain.Width = hsbPosition.Width
 
-            Dim bmpToDisplay As Bitmap = New Bitmap(pbMain.Width, pbMain.Height)
-            pbMain.Image = bmpToDisplay
+            pbMain.Image = New Bitmap(pbMain.Width, pbMain.Height)
 
             updScale()
             updimage()

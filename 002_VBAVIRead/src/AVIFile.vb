@@ -183,7 +183,7 @@ Public Class AVIFile
             With CType(video.VideoFrames(j), IVideoFrame)
                 ' A zero-size frame is written as a DropFrame placeholder.
                 If .getFrameDataSize = 0 Then
-                    videoChunk = CType(New DropFrame, RIFF00dc)
+                    videoChunk = New DropFrame
                 Else
                     videoChunk = New RIFF00dc(0, .isKeyFrame, .getFrameData)
                 End If

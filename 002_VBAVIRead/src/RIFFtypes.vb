@@ -89,11 +89,9 @@ Public Class RIFF00wb
         Return False
     End Function
     Public Overrides Function ToString() As String
-        Dim str As String = _
-        "Audio frame" + vbCrLf + _
+        Return "Audio frame" + vbCrLf + _
         "Size = " + (getSize - 8).ToString + vbCrLf + _
         "Stream Numer = " + stmNum.ToString
-        Return str
     End Function
     Public Function getStreamNumber() As Integer Implements IAVIStreamFrame.getStreamNumber
         Return stmNum
@@ -211,11 +209,9 @@ Public Class RIFF00pc
     End Function
 
     Public Overrides Function ToString() As String
-        Dim str As String = _
-        "Paletter Changes" + vbCrLf + _
+        Return "Paletter Changes" + vbCrLf + _
         "Size = " + (getSize - 8).ToString + vbCrLf + _
         "Stream Number = " + stmNum.ToString
-        Return str
     End Function
 
     Public Function getStreamNumber() As Integer Implements IAVIStreamFrame.getStreamNumber
