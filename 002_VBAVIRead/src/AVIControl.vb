@@ -216,7 +216,7 @@ Public Class AVIControl
         ' numbers above, 2000 gives 12 px and is rejected, while 5000 gives 30 px and is kept.
         If CInt(firstScaleV / 5 / maxFrameSize * (pbMain.Height - fnScaleH)) > MIN_BAR_INTERVAL Then
             firstScaleV = CInt(firstScaleV / 5)
-        ElseIf firstScaleV / 2 / maxFrameSize * (pbMain.Height - fnScaleH) > 20 Then
+        ElseIf firstScaleV / 2 / maxFrameSize * (pbMain.Height - fnScaleH) > MIN_BAR_INTERVAL Then
             firstScaleV = CInt(firstScaleV / 2)
         ElseIf firstScaleV = 0 Then
             firstScaleV = 1
@@ -297,7 +297,7 @@ Public Class AVIControl
                     frameSize = CInt((v00d.getSize - 8) / maxFrameSize * (pbMain.Height - fnScaleH))
                     ' Only an index flag of exactly &H10 (AVIIF_KEYFRAME) gets the key-frame
                     ' colour. Any other flag combination is drawn as an ordinary frame.
-                    If v00d.idxType = &H10 Then
+                    If v00d.idxType = VFW32.AVIIF_KEYFRAME Then
                         g.FillRectangle(kBrush, scaleWidth + onPaper * barWidth, pbMain.Height - frameSize - 1 - fnScaleH, barWidth, frameSize)
                     Else
                         g.FillRectangle(bBrush, scaleWidth + onPaper * barWidth, pbMain.Height - frameSize - 1 - fnScaleH, barWidth, frameSize)

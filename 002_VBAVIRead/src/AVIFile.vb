@@ -1254,7 +1254,7 @@ Public Class AVIFile
                     End While
                     ' Entries whose idxtype is not 16 get the sign bit set in the size field; the
                     ' size itself stays in the low 31 bits.
-                    If CType(temp, IIndexable).idxtype <> 16 Then
+                    If CType(temp, IIndexable).idxtype <> VFW32.AVIIF_KEYFRAME Then
                         CType(ixList(.getStreamNumber), RIFFix00).addData(New IX01Data(j, DataConverter.uInt2Int(temp.getSize - 8) Or Integer.MinValue))
                     Else
                         CType(ixList(.getStreamNumber), RIFFix00).addData(New IX01Data(j, DataConverter.uInt2Int(temp.getSize - 8)))
