@@ -28,7 +28,7 @@ Public Class AVIFile
     ''' </summary>
     Public Sub New(ByVal percent As IProgressionViewer, ByVal video As VideoStream, ByVal audioList() As AudioStream, ByVal audioDelay As Integer)
         frameHandle = CInt(Rnd() * Integer.MaxValue)
-        Dim strhNode As New RIFFAVI
+        Dim aviNode As New RIFFAVI
         Dim avihNode As New RIFFavih
         Dim hdrlNode As New RIFFLIST("hdrl")
         Dim strlNode As RIFFLIST
@@ -42,7 +42,7 @@ Public Class AVIFile
 
         'build hdrl>avih,junk
 
-        DataConverter.string2Byte("AVI ", strhNode.subType, 0)
+        DataConverter.string2Byte("AVI ", aviNode.subType, 0)
         avihNode.dwFlags = AVIFlags.HASINDEX Or AVIFlags.TrustCkType
 
         avihNode.dwHeight = video.bmpInfoHdr.biHeight
@@ -136,13 +136,13 @@ Public Class AVIFile
         ' once a split happens.
         CType(odmlNode.dataList(0), RIFFdmlh).dwFrames = video.VideoFrames.Count
         hdrlNode.dataList.Add(odmlNode)
-        strhNode.dataList.Add(hdrlNode)
+        aviNode.dataList.Add(hdrlNode)
 
         'build movi
 
 
         moviNode = New RIFFLIST("movi")
-        strhNode.dataList.Add(moviNode)
+        aviNode.dataList.Add(moviNode)
         For j = 0 To audioList.Length - 1
             audioList(j).initGettingAudio(j + 1, percent)
             ' Moves each audio stream to its start shifted by the delay; e.g. audioDelay 200
@@ -197,13 +197,13 @@ Public Class AVIFile
                 If chunkList.Count = 0 Then
                     ' Only the first split sets avih, to the number of frames held by the first
                     ' segment.
-                    CType(strhNode.findChunk("avih"), RIFFavih).dwTotalFrames = j + 1
+                    CType(aviNode.findChunk("avih"), RIFFavih).dwTotalFrames = j + 1
                 End If
-                chunkList.Add(strhNode)
-                strhNode = New RIFFAVI
-                DataConverter.string2Byte("AVIX", strhNode.subType, 0)
+                chunkList.Add(aviNode)
+                aviNode = New RIFFAVI
+                DataConverter.string2Byte("AVIX", aviNode.subType, 0)
                 moviNode = New RIFFLIST("movi")
-                strhNode.dataList.Add(moviNode)
+                aviNode.dataList.Add(moviNode)
                 tail = 0
             End If
 
@@ -214,7 +214,7 @@ Public Class AVIFile
         If percent.isCancelled Then Return        'Cancel by Esc
         ''''''////////////////
 
-        chunkList.Add(strhNode)
+        chunkList.Add(aviNode)
         ' Indexes come last because their offsets depend on the final layout, including the JUNK
         ' padding.
         rebuildJunkChunk()
@@ -1026,18 +1026,18 @@ Public Class AVIFile
     Public Sub rebuildJunkChunk()
         ' Removes every JUNK chunk from all segments, adds one to each strl of the first segment,
         ' and pads before the first movi to a 2048-byte boundary.
-        Dim i As Integer, hdrl As RIFFLIST, s As RIFFLIST
-        Dim j As RIFFJUNK
+        Dim i As Integer, hdrl As RIFFLIST, movi As RIFFLIST
+        Dim junk As RIFFJUNK
 
         For i = 0 To chunkList.Count - 1
-            j = CType(CType(chunkList.Item(i), RIFFAVI).findChunk("JUNK"), RIFFJUNK)
-            While Not j Is Nothing
-                CType(chunkList.Item(i), RIFFAVI).remove(j)
-                j = CType(CType(chunkList.Item(i), RIFFAVI).findChunk("JUNK"), RIFFJUNK)
+            junk = CType(CType(chunkList.Item(i), RIFFAVI).findChunk("JUNK"), RIFFJUNK)
+            While Not junk Is Nothing
+                CType(chunkList.Item(i), RIFFAVI).remove(junk)
+                junk = CType(CType(chunkList.Item(i), RIFFAVI).findChunk("JUNK"), RIFFJUNK)
             End While
         Next
-        s = CType(CType(chunkList.Item(0), RIFFAVI).findChunk("movi"), RIFFLIST)
-        If s Is Nothing Then Exit Sub
+        movi = CType(CType(chunkList.Item(0), RIFFAVI).findChunk("movi"), RIFFLIST)
+        If movi Is Nothing Then Exit Sub
         hdrl = CType(CType(chunkList.Item(0), RIFFAVI).findChunk("hdrl"), RIFFLIST)
         For i = 0 To hdrl.dataList.Count - 1
             If CType(hdrl.dataList(i), IRIFFFormat).isList Then
@@ -1049,7 +1049,7 @@ Public Class AVIFile
         ' Size is 2048 minus the offset's remainder, minus 8 for the JUNK header; e.g. offset 5000
         ' gives 2048 - 904 - 8 = 1136. A remainder of 0 still gives 2040, and one above 2040, which
         ' leaves no room for the header, pads on to the boundary after next.
-        CType(chunkList.Item(0), RIFFAVI).dataList.Insert(CType(chunkList.Item(0), RIFFAVI).dataList.IndexOf(s), New RIFFJUNK(CInt((4096 - CType(chunkList.Item(0), RIFFAVI).getBaseOffset(s) Mod 2048 - 8) Mod 2048)))
+        CType(chunkList.Item(0), RIFFAVI).dataList.Insert(CType(chunkList.Item(0), RIFFAVI).dataList.IndexOf(movi), New RIFFJUNK(CInt((4096 - CType(chunkList.Item(0), RIFFAVI).getBaseOffset(movi) Mod 2048 - 8) Mod 2048)))
     End Sub
 
     ''' <summary>
@@ -1079,7 +1079,7 @@ Public Class AVIFile
         Dim avih As RIFFavih = CType(findChunk("avih"), RIFFavih)
         Dim dmlh As RIFFdmlh = CType(findChunk("dmlh"), RIFFdmlh)
         Dim stmHeader As New ArrayList                    'sort by stream ID
-        Dim temp As IRIFFFormat, hdrl As RIFFLIST, j As Integer, k As Integer, avi As RIFFLIST
+        Dim temp As IRIFFFormat, hdrl As RIFFLIST, j As Integer, k As Integer, movi As RIFFLIST
 
         hdrl = CType(findChunk("hdrl"), RIFFLIST) : j = 0
         For j = 0 To hdrl.dataList.Count - 1
@@ -1093,9 +1093,9 @@ Public Class AVIFile
         Next
 
         For j = 0 To chunkList.Count - 1 ' for each AVI chunk
-            avi = CType(CType(chunkList.Item(j), RIFFAVI).findChunk("movi"), RIFFLIST)
-            For k = 0 To avi.dataList.Count - 1
-                temp = CType(avi.dataList(k), IRIFFFormat)
+            movi = CType(CType(chunkList.Item(j), RIFFAVI).findChunk("movi"), RIFFLIST)
+            For k = 0 To movi.dataList.Count - 1
+                temp = CType(movi.dataList(k), IRIFFFormat)
                 If temp.isVideoFrame Then
                     CType(stmHeader.Item(CType(temp, RIFF00dc).getStreamNumber), RIFFstrh).dwLength += 1
                 End If
@@ -1113,10 +1113,10 @@ Public Class AVIFile
     ''' False.
     ''' </summary>
     Public Sub reconstructIndexes(ByVal percent As IProgressionViewer)
-        Dim temp As IRIFFFormat, curAVI As RIFFLIST
+        Dim temp As IRIFFFormat, movi As RIFFLIST
         Dim avi As RIFFAVI
         Dim cindx As RIFFix00, i As Integer
-        Dim frameList As ArrayList
+        Dim ixList As ArrayList
         Dim sIndex As Integer, baseVal As Long
         While CType(chunkList(0), RIFFLIST).findChunk("idx1") IsNot Nothing
             'remove indexes built from last ix00 Block, cause they are different from actual location
@@ -1125,12 +1125,12 @@ Public Class AVIFile
         While CType(chunkList(0), RIFFLIST).findChunk("indx") IsNot Nothing
             CType(chunkList(0), RIFFLIST).remove(CType(chunkList(0), RIFFLIST).findChunk("indx"))
         End While
-        curAVI = CType(CType(chunkList(0), RIFFLIST).findChunk("movi"), RIFFLIST)
-        If curAVI Is Nothing Then Exit Sub
+        movi = CType(CType(chunkList(0), RIFFLIST).findChunk("movi"), RIFFLIST)
+        If movi Is Nothing Then Exit Sub
         ' With the 12 added in rebuildIdx1, this makes the first idx1 offset 4.
         i = -8
         Dim idx1 As New RIFFidx1
-        rebuildIdx1(idx1, curAVI, percent, i)
+        rebuildIdx1(idx1, movi, percent, i)
         If CType(chunkList(0), RIFFLIST).findChunk("INFO") Is Nothing Then
             CType(chunkList(0), RIFFLIST).dataList.Add(idx1)
         Else
@@ -1167,7 +1167,7 @@ Public Class AVIFile
                 temp = CType(avi.dataList(i), IRIFFFormat)
                 If temp.getRIFFType() = "LIST" Then
                     If DataConverter.byte2String(CType(temp, RIFFLIST).getSubType, 0, 4) = "movi" Then
-                        curAVI = CType(temp, RIFFLIST) : Exit For
+                        movi = CType(temp, RIFFLIST) : Exit For
                     Else
                         baseVal += temp.getSize() + (temp.getSize() And 1)
                     End If
@@ -1176,26 +1176,26 @@ Public Class AVIFile
                 End If
             Next i
 
-            frameList = New ArrayList
+            ixList = New ArrayList
             ' Slot 0 is created up front so that list index equals stream number, with stream 0
             ' taken as the video stream.
-            frameList.Add(New RIFFix00(0))                         'just for streamNumber of video = 0
+            ixList.Add(New RIFFix00(0))                         'just for streamNumber of video = 0
             ' baseVal + 12 points right past this segment's "LIST", size and "movi".
-            CType(frameList(0), RIFFix00).qwBaseOffset = baseVal + 12
-            CType(frameList(0), RIFFix00).dwChunkId = DataConverter.string2Byte("00dc")
+            CType(ixList(0), RIFFix00).qwBaseOffset = baseVal + 12
+            CType(ixList(0), RIFFix00).dwChunkId = DataConverter.string2Byte("00dc")
 
             ' Starting at 8 makes each entry point past its chunk's 8-byte header to the data.
-            rebuildIx00(frameList, curAVI, baseVal, 8)
+            rebuildIx00(ixList, movi, baseVal, 8)
             ' A stream with no chunk in this segment, e.g. audio that ended earlier, gets an empty one.
-            While frameList.Count < audsBlkAlign.Length
-                frameList.Add(New RIFFix00(frameList.Count)) : CType(frameList(frameList.Count - 1), RIFFix00).qwBaseOffset = baseVal + 12
-                CType(frameList(frameList.Count - 1), RIFFix00).dwChunkId = DataConverter.string2Byte((frameList.Count - 1).ToString("00") + "wb")
+            While ixList.Count < audsBlkAlign.Length
+                ixList.Add(New RIFFix00(ixList.Count)) : CType(ixList(ixList.Count - 1), RIFFix00).qwBaseOffset = baseVal + 12
+                CType(ixList(ixList.Count - 1), RIFFix00).dwChunkId = DataConverter.string2Byte((ixList.Count - 1).ToString("00") + "wb")
             End While
-            For i = 0 To frameList.Count - 1
+            For i = 0 To ixList.Count - 1
                 ' clean next pointer
-                CType(frameList(i), RIFFix00).nEntriesInUse = CType(frameList(i), RIFFix00).indexes.Count
-                CType(frameList(i), RIFFix00).addData(New IX01Data(0, 0))
-                curAVI.dataList.Add(frameList(i))
+                CType(ixList(i), RIFFix00).nEntriesInUse = CType(ixList(i), RIFFix00).indexes.Count
+                CType(ixList(i), RIFFix00).addData(New IX01Data(0, 0))
+                movi.dataList.Add(ixList(i))
             Next i
         Next sIndex
         'Reconstruct indexes points from ix00 chunk to Indx chunk
@@ -1232,10 +1232,10 @@ Public Class AVIFile
     ''' Fills one RIFFix00 per stream number, appending entries in movi order with each chunk's data
     ''' offset relative to qwBaseOffset.
     ''' </summary>
-    Private Sub rebuildIx00(ByVal ixList As ArrayList, ByVal movi As RIFFLIST, ByVal baseOffset As Long, ByVal initKVal As Integer)
+    Private Sub rebuildIx00(ByVal ixList As ArrayList, ByVal movi As RIFFLIST, ByVal baseOffset As Long, ByVal startOfst As Integer)
         Dim j, i As Integer : Dim temp As IRIFFFormat
 
-        j = initKVal
+        j = startOfst
         i = 0
         While i < movi.dataList.Count
             temp = CType(movi.dataList(i), IRIFFFormat)
