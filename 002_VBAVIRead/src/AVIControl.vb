@@ -493,13 +493,13 @@ Public Class AVIControl
 
         ' Find the stream header of the first strl list whose stream type is vids. Only that one
         ' is offered for a rate change.
-        Dim hdrList As ArrayList = CType(theFile.findChunk("hdrl"), RIFFLIST).dataList, dataList As RIFFLIST
+        Dim hdrList As ArrayList = CType(theFile.findChunk("hdrl"), RIFFLIST).dataList, strl As RIFFLIST
         For i As Integer = 0 To hdrList.Count - 1
             If CType(hdrList(i), IRIFFFormat).getRIFFType = "LIST" Then
-                dataList = CType(hdrList(i), RIFFLIST)
-                If byteEquals(dataList.getSubType, "strl") Then
-                    If byteEquals(CType(dataList.findChunk("strh"), RIFFstrh).strType, "vids") Then
-                        strh = CType(dataList.findChunk("strh"), RIFFstrh)
+                strl = CType(hdrList(i), RIFFLIST)
+                If byteEquals(strl.getSubType, "strl") Then
+                    If byteEquals(CType(strl.findChunk("strh"), RIFFstrh).strType, "vids") Then
+                        strh = CType(strl.findChunk("strh"), RIFFstrh)
                         Exit For
                     End If
 

@@ -259,7 +259,7 @@ Public Class RIFFLIST
 
     Public Sub readIdx1(ByVal percent As IProgressionViewer, ByVal idx1 As RIFFidx1)
         Dim data As IRIFFFormat
-        Dim i, j, [cType] As Integer
+        Dim i, j, flags As Integer
 
         If idx1 Is Nothing Then Return
 
@@ -292,15 +292,15 @@ Public Class RIFFLIST
                data.getSize - 8 = DirectCast(idx1.indexes(j), IDX1Data).length Then
                 ' if is same chunk as idx1, add chunk type.
 
-                [cType] = DirectCast(idx1.indexes(j), IDX1Data).chunkSubType ' keyframe only
+                flags = DirectCast(idx1.indexes(j), IDX1Data).chunkSubType ' keyframe only
 
                 If data.isVideoFrame Then ' 00xxは種別が0か16の2種類しかないので。
-                    DirectCast(data, RIFF00dc).idxType = [cType]
+                    DirectCast(data, RIFF00dc).idxType = flags
                 ElseIf data.isAudioFrame Then
                     ' do nothing
                 Else
                     ' other
-                    DirectCast(data, RIFFunkn).idxType = [cType]
+                    DirectCast(data, RIFFunkn).idxType = flags
                 End If
 
                 j += 1
