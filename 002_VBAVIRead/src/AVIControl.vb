@@ -146,8 +146,7 @@ Public Class AVIControl
             pbMain.Height = hsbPosition.Top
             pbMain.Width = hsbPosition.Width
 
-            Dim bmpToDisplay As Bitmap = New Bitmap(pbMain.Width, pbMain.Height)
-            pbMain.Image = bmpToDisplay
+            pbMain.Image = New Bitmap(pbMain.Width, pbMain.Height)
 
             updScale()
             updimage()
@@ -217,7 +216,7 @@ Public Class AVIControl
         ' numbers above, 2000 gives 12 px and is rejected, while 5000 gives 30 px and is kept.
         If CInt(firstScaleV / 5 / maxFrameSize * (pbMain.Height - fnScaleH)) > MIN_BAR_INTERVAL Then
             firstScaleV = CInt(firstScaleV / 5)
-        ElseIf firstScaleV / 2 / maxFrameSize * (pbMain.Height - fnScaleH) > 20 Then
+        ElseIf firstScaleV / 2 / maxFrameSize * (pbMain.Height - fnScaleH) > MIN_BAR_INTERVAL Then
             firstScaleV = CInt(firstScaleV / 2)
         ElseIf firstScaleV = 0 Then
             firstScaleV = 1
@@ -298,7 +297,7 @@ Public Class AVIControl
                     frameSize = CInt((v00d.getSize - 8) / maxFrameSize * (pbMain.Height - fnScaleH))
                     ' Only an index flag of exactly &H10 (AVIIF_KEYFRAME) gets the key-frame
                     ' colour. Any other flag combination is drawn as an ordinary frame.
-                    If v00d.idxType = &H10 Then
+                    If v00d.idxType = VFW32.AVIIF_KEYFRAME Then
                         g.FillRectangle(kBrush, scaleWidth + onPaper * barWidth, pbMain.Height - frameSize - 1 - fnScaleH, barWidth, frameSize)
                     Else
                         g.FillRectangle(bBrush, scaleWidth + onPaper * barWidth, pbMain.Height - frameSize - 1 - fnScaleH, barWidth, frameSize)
@@ -321,7 +320,6 @@ Public Class AVIControl
 
     Private Sub updScale()
         If Not init Then Exit Sub
-        Dim avih As RIFFavih = CType(theFile.findChunk("avih"), RIFFavih)
 
         Dim maxFrm As Double
 
@@ -495,13 +493,13 @@ Public Class AVIControl
 
         ' Find the stream header of the first strl list whose stream type is vids. Only that one
         ' is offered for a rate change.
-        Dim hdrList As ArrayList = CType(theFile.findChunk("hdrl"), RIFFLIST).dataList, dataList As RIFFLIST
+        Dim hdrList As ArrayList = CType(theFile.findChunk("hdrl"), RIFFLIST).dataList, strl As RIFFLIST
         For i As Integer = 0 To hdrList.Count - 1
             If CType(hdrList(i), IRIFFFormat).getRIFFType = "LIST" Then
-                dataList = CType(hdrList(i), RIFFLIST)
-                If byteEquals(dataList.getSubType, "strl") Then
-                    If byteEquals(CType(dataList.findChunk("strh"), RIFFstrh).strType, "vids") Then
-                        strh = CType(dataList.findChunk("strh"), RIFFstrh)
+                strl = CType(hdrList(i), RIFFLIST)
+                If byteEquals(strl.getSubType, "strl") Then
+                    If byteEquals(CType(strl.findChunk("strh"), RIFFstrh).strType, "vids") Then
+                        strh = CType(strl.findChunk("strh"), RIFFstrh)
                         Exit For
                     End If
 
@@ -709,7 +707,6 @@ Public Class AVIControl
     End Sub
 
     Private Sub mnuInfoChunk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuInfoChunk.Click
-        Dim infoList As RIFFLIST = theFile.getInfoChunk
         Dim tmp As New frmInfoChunk(theFile.getInfoChunk)
         If tmp.ShowDialog(Me) = DialogResult.OK Then
             theFile.changeInfoChunk(tmp.infoList)

@@ -183,11 +183,9 @@ Public Class RIFFLIST
 
     Private Sub readIx00(ByVal ix01 As RIFFix00)
         Dim i, j As Integer
-        Dim [cType] As String
         Dim data As IRIFFFormat
 
         i = 0
-        [cType] = DataConverter.byte2String(ix01.dwChunkId, 0, 4)
         j = 0
         Do While i < dataList.Count And j < ix01.indexes.Count
             data = DirectCast(dataList.Item(i), IRIFFFormat)
@@ -261,8 +259,7 @@ Public Class RIFFLIST
 
     Public Sub readIdx1(ByVal percent As IProgressionViewer, ByVal idx1 As RIFFidx1)
         Dim data As IRIFFFormat
-        Dim i, j, [cType] As Integer
-        Dim idx As IDX1Data
+        Dim i, j, flags As Integer
 
         If idx1 Is Nothing Then Return
 
@@ -295,15 +292,15 @@ Public Class RIFFLIST
                data.getSize - 8 = DirectCast(idx1.indexes(j), IDX1Data).length Then
                 ' if is same chunk as idx1, add chunk type.
 
-                [cType] = DirectCast(idx1.indexes(j), IDX1Data).chunkSubType ' keyframe only
+                flags = DirectCast(idx1.indexes(j), IDX1Data).chunkSubType ' keyframe only
 
                 If data.isVideoFrame Then ' 00xxは種別が0か16の2種類しかないので。
-                    DirectCast(data, RIFF00dc).idxType = [cType]
+                    DirectCast(data, RIFF00dc).idxType = flags
                 ElseIf data.isAudioFrame Then
                     ' do nothing
                 Else
                     ' other
-                    DirectCast(data, RIFFunkn).idxType = [cType]
+                    DirectCast(data, RIFFunkn).idxType = flags
                 End If
 
                 j += 1
