@@ -99,13 +99,10 @@ Public Class BaseForm
         ' Dropped files are opened here, when the drag leaves while the pointer is still inside
         ' the form's screen bounds and the form is enabled.
         If mouseInForm() And blnDragDrop And Me.Enabled Then
-            Dim strData As String = ""
-            Dim vbEquivalent As Object = dropSource.Data.GetData("FileNameW")
-            Dim arrData() As String = vbEquivalent
+            Dim arrData() As String = dropSource.Data.GetData("FileNameW")
             Dim value As String
             For Each value In arrData
-                strData = value
-                testFile(strData)
+                testFile(value)
             Next
         Else
 

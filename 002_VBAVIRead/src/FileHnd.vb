@@ -265,8 +265,6 @@ Friend Class SM4LFile
             Return Nothing
         End Try
 
-        Dim bADO As Long = DataConverter.readInt64(buf, 8)
-
         Dim bufo As Long = 16
         Dim pk As New PackageFile(name)
         Dim si As Integer = 0

@@ -184,14 +184,12 @@ Partial Friend Class frmChapters
 	''' catches that.
 	''' </summary>
 	Private Function parseFrameTime(ByVal tim As String) As Integer
-		Dim retCh As Chapter
 		Dim firstStr As String
 		Dim icTim As Double
 		Dim i As Double
 		Dim c As Double
 		Dim sec As Double
 
-        retCh = New Chapter
 		firstStr = tim
 		i = CDbl(firstStr.Substring(0, firstStr.IndexOf(":")))
 		firstStr = firstStr.Substring(firstStr.IndexOf(":") + 1)
@@ -208,9 +206,7 @@ Partial Friend Class frmChapters
 		
 		c = c + (i * 60)
 		sec = sec + icTim + (c * 60)
-        Dim millis As Double = CDbl(sec * dwRate) / CDbl(dwScale)
-
-		Return CInt(millis)
+		Return CInt(sec * dwRate / CDbl(dwScale))
 	End Function
 	
 	Private Sub btnImport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnImport.Click

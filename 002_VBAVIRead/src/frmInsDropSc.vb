@@ -36,7 +36,6 @@ Public Class frmInsDropSc
             Exit Sub
         End If
         'save to registry
-        Dim LastFrameDelay As Integer = 1
         ' Registry errors are ignored so they never stop the dialog closing with OK.
         Try
             Dim r As Microsoft.Win32.RegistryKey = MyRegistry.getProgramKey("AVIRead")
