@@ -21,7 +21,7 @@ Partial Class BaseForm
         Me.mnuAVIRead = New System.Windows.Forms.MainMenu
         Me.mnuFile = New System.Windows.Forms.MenuItem
         Me.mnuOpen = New System.Windows.Forms.MenuItem
-        Me.mnuOpenNew = New System.Windows.Forms.MenuItem
+        Me.mnuOpenOld = New System.Windows.Forms.MenuItem
         Me.mnuScript = New System.Windows.Forms.MenuItem
         Me.mnuExit = New System.Windows.Forms.MenuItem
         Me.MenuItem1 = New System.Windows.Forms.MenuItem
@@ -45,7 +45,7 @@ Partial Class BaseForm
         '
         Me.mnuFile.Index = 0
         Me.mnuFile.MdiList = True
-        Me.mnuFile.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuOpen, Me.mnuOpenNew, Me.mnuPSSADPCM, Me.mnuScript, Me.mnuExit, Me.MenuItem1, Me.mnuTileH, Me.mnuTileV, Me.mnuCascade})
+        Me.mnuFile.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuOpen, Me.mnuOpenOld, Me.mnuPSSADPCM, Me.mnuScript, Me.mnuExit, Me.MenuItem1, Me.mnuTileH, Me.mnuTileV, Me.mnuCascade})
         Me.mnuFile.MergeOrder = 15
         Me.mnuFile.Text = "&Window"
         '
@@ -55,10 +55,10 @@ Partial Class BaseForm
         Me.mnuOpen.Shortcut = System.Windows.Forms.Shortcut.CtrlO
         Me.mnuOpen.Text = "&Open File"
         '
-        'mnuOpenNew
+        'mnuOpenOld
         '
-        Me.mnuOpenNew.Index = 1
-        Me.mnuOpenNew.Text = "O&pen File (Old Method)"
+        Me.mnuOpenOld.Index = 1
+        Me.mnuOpenOld.Text = "O&pen File (Old Method)"
         '
         'mnuScript
         '
@@ -151,7 +151,7 @@ Partial Class BaseForm
     Friend WithEvents mnuOperation As System.Windows.Forms.MainMenu
     Friend WithEvents mnuFile As System.Windows.Forms.MenuItem
     Friend WithEvents mnuPSSADPCM As System.Windows.Forms.MenuItem
-    Friend WithEvents mnuOpenNew As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuOpenOld As System.Windows.Forms.MenuItem
     Friend WithEvents mnuJobStop As System.Windows.Forms.MenuItem
     Friend WithEvents mnuJob As System.Windows.Forms.MenuItem
     Friend WithEvents mnuOpen As System.Windows.Forms.MenuItem

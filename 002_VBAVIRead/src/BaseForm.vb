@@ -294,14 +294,14 @@ Public Class BaseForm
     Public Sub testFile(ByVal filename As String)
         Dim base As String = FileUtil.getFullFileName(filename)
         Try
-            Dim fname As BinaryReader
+            Dim reader As BinaryReader
             Dim obj As New StreamReader(base)
-            fname = New BinaryReader(obj.BaseStream)
-            Dim data As New FileData(fname, 0, fname.BaseStream.Length)
+            reader = New BinaryReader(obj.BaseStream)
+            Dim data As New FileData(reader, 0, reader.BaseStream.Length)
             ' The reader is closed when no viewer keeps the data; otherwise it stays open behind
             ' the FileData passed on.
             If testStream(base, data) Then
-                fname.Close()
+                reader.Close()
             End If
         Catch ex As IOException
             MessageBox.Show("Error in reading " & base)
@@ -393,15 +393,15 @@ Public Class BaseForm
                     lastViewBase = lastBase
                     lastLength = 0
                 Else
-                    Dim percent As Integer = getWidth(lastValue)
+                    Dim length As Integer = getWidth(lastValue)
                     Dim aux As Graphics = Graphics.FromImage(pbPercent.Image)
-                    aux.FillRectangle(theBrush, 0, 0, percent, pbPercent.Height)
-                    aux.FillRectangle(bgBrush, percent + 1, 0, pbPercent.Width - percent, pbPercent.Height)
+                    aux.FillRectangle(theBrush, 0, 0, length, pbPercent.Height)
+                    aux.FillRectangle(bgBrush, length + 1, 0, pbPercent.Width - length, pbPercent.Height)
                     aux.Dispose()
                     updText()
                     pbPercent.Refresh()
                     lastViewBase = lastBase
-                    lastLength = percent
+                    lastLength = length
                 End If
             Else
                 lastViewBase = 0
@@ -418,13 +418,13 @@ Public Class BaseForm
                     pbPercent.Refresh()
                 End If
             Else
-                Dim percent As Integer = getWidth(lastValue)
-                If percent > lastLength Then
+                Dim length As Integer = getWidth(lastValue)
+                If length > lastLength Then
                     Dim aux As Graphics = Graphics.FromImage(pbPercent.Image)
-                    aux.FillRectangle(theBrush, 0, 0, percent, pbPercent.Height)
-                    aux.FillRectangle(bgBrush, percent + 1, 0, pbPercent.Width - percent, pbPercent.Height)
+                    aux.FillRectangle(theBrush, 0, 0, length, pbPercent.Height)
+                    aux.FillRectangle(bgBrush, length + 1, 0, pbPercent.Width - length, pbPercent.Height)
                     aux.Dispose()
-                    lastLength = percent
+                    lastLength = length
                     lastViewBase = lastBase
                     updText()
                     pbPercent.Refresh()
@@ -456,11 +456,11 @@ Public Class BaseForm
         aux.Dispose()
     End Sub
 
-    Private Function getWidth(ByVal percent As Long) As Integer
+    Private Function getWidth(ByVal value As Long) As Integer
         ' Values past the total fill the whole bar.
-        If percent > lastBase Then Return pbPercent.Width
+        If value > lastBase Then Return pbPercent.Width
         ' Example: 250 of 1000 on a 632-pixel bar gives 158 pixels.
-        getWidth = percent / lastBase * pbPercent.Width
+        getWidth = value / lastBase * pbPercent.Width
     End Function
 
     Public Sub BaseForm_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
@@ -495,7 +495,7 @@ Public Class BaseForm
     ''' Handles the "Old Method" item. The dialog is modal, so the flag covers every file opened
     ''' from it, and it is cleared again afterwards. Drag-and-drop always uses the new viewer.
     ''' </summary>
-    Private Sub mnuOpenOld_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOpenNew.Click
+    Private Sub mnuOpenOld_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuOpenOld.Click
         oldType = True
         mnuOpen_Click(sender, e)
         oldType = False

@@ -185,27 +185,27 @@ Partial Friend Class frmChapters
 	''' </summary>
 	Private Function parseFrameTime(ByVal tim As String) As Integer
 		Dim firstStr As String
-		Dim icTim As Double
-		Dim i As Double
-		Dim c As Double
+		Dim fraction As Double
+		Dim hour As Double
+		Dim min As Double
 		Dim sec As Double
 
 		firstStr = tim
-		i = CDbl(firstStr.Substring(0, firstStr.IndexOf(":")))
+		hour = CDbl(firstStr.Substring(0, firstStr.IndexOf(":")))
 		firstStr = firstStr.Substring(firstStr.IndexOf(":") + 1)
-		c = CDbl(firstStr.Substring(0, firstStr.IndexOf(":")))
+		min = CDbl(firstStr.Substring(0, firstStr.IndexOf(":")))
 		firstStr = firstStr.Substring(firstStr.IndexOf(":") + 1)
 		If firstStr.IndexOf(":") <> -1 Then
 			sec = CDbl(firstStr.Substring(0, firstStr.IndexOf(":")))
 			firstStr = firstStr.Substring(firstStr.IndexOf(":") + 1)
-			icTim = CDbl(firstStr) / (10 ^ firstStr.Length)
+			fraction = CDbl(firstStr) / (10 ^ firstStr.Length)
 		Else
 			sec = CDbl(firstStr)
-			icTim = 0
+			fraction = 0
 		End If
 		
-		c = c + (i * 60)
-		sec = sec + icTim + (c * 60)
+		min = min + (hour * 60)
+		sec = sec + fraction + (min * 60)
 		Return CInt(sec * dwRate / CDbl(dwScale))
 	End Function
 	
