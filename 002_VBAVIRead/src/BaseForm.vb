@@ -430,7 +430,7 @@ Public Class BaseForm
                     pbPercent.Refresh()
                     ' Ticks are 100 ns, so 10000000 is one second. Pumping messages at most once a
                     ' second lets Stop, Escape and closing be handled during the job.
-                    If DateTime.Now.Ticks - stTime > 10000000 Then
+                    If DateTime.Now.Ticks - stTime > TimeSpan.TicksPerSecond Then
                         Application.DoEvents()
                         stTime = DateTime.Now.Ticks
                     End If
