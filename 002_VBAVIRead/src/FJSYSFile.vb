@@ -6,7 +6,7 @@ Class FJSYSFile
     End Sub
 
     Public Function handleData(ByVal name As String, ByVal data As IStreamData, ByVal percent As IProgressionViewer) As IFile Implements IFileHandler.handleData
-        Dim buff(31) As Byte, nameindex As Integer, namemap() As Byte, namelen As Integer, fileindex As Integer, nameoffset As Integer, off As Long, cnt As Long
+        Dim buff(31) As Byte, nameindex As Integer, namemap() As Byte, fileindex As Integer, nameoffset As Integer, off As Long, cnt As Long
         off = 84
         data.getRealData(buff, 0, 0, 20)
         If Not DataConverter.readInt32(buff, 0) = &H59534A46 Then Return Nothing

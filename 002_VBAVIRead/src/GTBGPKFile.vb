@@ -12,8 +12,6 @@ Friend Class GTBGPKFile
 
         Dim fd As FileData, br As System.IO.BinaryReader
 
-        Dim offset As Long = 0
-
         If Not (name.ToUpper.EndsWith(".GTB")) Then Return Nothing
 
 

@@ -38,7 +38,6 @@ Public Class MyStreamReader
 
         Dim temp As Char
         Dim ret As String = ""
-        Dim u8 As New System.Text.UTF8Encoding
         Dim enc As Text.Encoding
         If codePage > 0 Then enc = Text.Encoding.GetEncoding(codePage)
         ' Returns Nothing at end of data and "" for an empty line.
