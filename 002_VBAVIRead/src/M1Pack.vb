@@ -30,7 +30,7 @@ Friend Class M1Pack
                 While i4 < lab.Length
                     If (lab(i4) And &H80) = &H80 Then
                         Dim stdScale As Integer = (lab(i4 + 1) \ 32) And 1
-                        Dim stdSize As Integer = CType(DataConverter.readMInt16(lab, i4 + 1), Integer) And &H1FFF
+                        Dim stdSize As Integer = DataConverter.readMInt16(lab, i4 + 1) And &H1FFF
                         piBounds.Add("Stream 0x" + Hex(lab(i4)) + " STD_buffer_bound_scale=" + stdScale.ToString + ", STD_buffer_size_bound=" + stdSize.ToString)
                     End If
                     i4 += 3
@@ -94,7 +94,7 @@ Friend Class M1Pack
 
                     If (lab(pointer2) And &HC0) = &H40 Then
                         Dim stdScale As Integer = (lab(pointer2) \ 32) And 1
-                        Dim stdSize As Integer = CType(DataConverter.readMInt16(lab, pointer2), Integer) And &H1FFF
+                        Dim stdSize As Integer = DataConverter.readMInt16(lab, pointer2) And &H1FFF
                         item.value += "STD_buffer_scale: " + stdScale.ToString + ControlChars.NewLine
                         item.value += "STD_buffer_size: " + stdSize.ToString + ControlChars.NewLine
                         pointer2 += 2
@@ -102,14 +102,14 @@ Friend Class M1Pack
 
                     Dim ptm, dtm As Long
                     If (lab(pointer2) And &HF0) = &H20 Then
-                        ptm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
+                        ptm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (DataConverter.readMInt16(lab, pointer2 + 1) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
                         item.value += "presentation_time_stamp: " + M1PFile.ts2str(ptm) + ControlChars.NewLine
                         pointer2 += 5
                     ElseIf (lab(pointer2) And &HF0) = &H30 Then
-                        ptm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
+                        ptm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (DataConverter.readMInt16(lab, pointer2 + 1) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
                         item.value += "presentation_time_stamp: " + M1PFile.ts2str(ptm) + ControlChars.NewLine
                         pointer2 += 5
-                        dtm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (CType(DataConverter.readMInt16(lab, pointer2 + 1), Integer) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
+                        dtm = (CLng(lab(pointer2)) And &HE) * &H20000000L + (DataConverter.readMInt16(lab, pointer2 + 1) And &HFFFE) * 16384L + (DataConverter.readMInt16(lab, pointer2 + 3) And &HFFFF) \ 2
                         item.value += "decoding_time_stamp: " + M1PFile.ts2str(dtm) + ControlChars.NewLine
                         pointer2 += 5
                     ElseIf lab(pointer2) = &HF Then

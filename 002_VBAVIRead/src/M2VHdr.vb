@@ -116,15 +116,15 @@ Public Class M2VHdr
                     ' Byte i + j*8 holds intraQ(i)(j) and byte i + j*8 + 64 holds interQ(i)(j).
                     ' Stored names are compared byte for byte, so this layout must stay the same
                     ' as the one in btnSaveName_Click.
-                    matrix(CInt(i + j * 8)) = CByte(thefile.intraQ(i)(j))
-                    matrix(CInt(i + j * 8) + 64) = CByte(thefile.interQ(i)(j))
+                    matrix(i + j * 8) = CByte(thefile.intraQ(i)(j))
+                    matrix(i + j * 8 + 64) = CByte(thefile.interQ(i)(j))
                     j = j + 1
                 End While
                 i = i + 1
             End While
 
             Dim count As Integer
-            count = CInt(key.ValueCount)
+            count = key.ValueCount
             i = 0
             While (i < count)
                 Dim cur_matrix() As Byte = CType(key.GetValue(entries(i)), Byte())
@@ -206,8 +206,8 @@ Public Class M2VHdr
             While (i < 8)
                 j = 0
                 While j < 8
-                    matrix(CInt(i + j * 8)) = CByte(thefile.intraQ(i)(j))
-                    matrix(CInt(i + j * 8) + 64) = CByte(thefile.interQ(i)(j))
+                    matrix(i + j * 8) = CByte(thefile.intraQ(i)(j))
+                    matrix(i + j * 8 + 64) = CByte(thefile.interQ(i)(j))
                     j = j + 1
                 End While
                 i = i + 1
