@@ -14,7 +14,7 @@ Class BMPFile
         If Not DataConverter.byte2String(buf, 0, 2) = "BM" Then Return Nothing
         If Not DataConverter.readInt32(buf, 2) = data.getSize Then Return Nothing
         If Not DataConverter.readInt32(buf, 6) = 0 Then Return Nothing
-        Dim offset As Integer, fx As Integer
+        Dim offset As Integer, compression As Integer
         offset = DataConverter.readInt32(buf, 10)
         If Not DataConverter.readInt32(buf, 14) = 40 Then Return Nothing
         Dim width, height, bit As Integer
@@ -22,8 +22,8 @@ Class BMPFile
         height = DataConverter.readInt32(buf, 22)
         If Not DataConverter.readInt16(buf, 26) = 1 Then Return Nothing
         bit = DataConverter.readInt16(buf, 28)
-        fx = DataConverter.readInt32(buf, 30)
-        If Not fx = 0 Then Return Nothing
+        compression = DataConverter.readInt32(buf, 30)
+        If Not compression = 0 Then Return Nothing
         If width <= 0 OrElse height <= 0 OrElse offset < 0 Then Return Nothing
         Dim pixelBytes As Double = Math.Floor(CDbl(width) * CDbl(height) * CDbl(Math.Max(bit, 1)) / 8.0)
         If CDbl(offset) + pixelBytes > CDbl(data.getSize) Then Return Nothing

@@ -4,7 +4,7 @@ Public Class DLL
     ''' </summary>
     Public Declare Auto Function LoadLibrary Lib "Kernel32" (ByVal fileName As String) As Integer
     Public Declare Function FreeLibrary Lib "Kernel32" (ByVal hModule As Integer) As Integer
-    Public Declare Function GetProcAddress Lib "Kernel32" (ByVal hModule As Integer, ByVal fileName As String) As IntPtr
+    Public Declare Function GetProcAddress Lib "Kernel32" (ByVal hModule As Integer, ByVal procName As String) As IntPtr
     ''' <summary>
     ''' Three overloads of one native entry point differ only in whether para1 and para2 are managed
     ''' byte arrays or IntPtrs. Callers pass in nParam how many para values they use.

@@ -30,15 +30,15 @@ Friend Class GTBGPKFile
 
         End Try
 
-        Dim offsetData() As Byte = data.getRealData(4, count * 4)
-        Dim lengData() As Byte = data.getRealData(count * 4 + 4, count * 4)
+        Dim nameOffsetData() As Byte = data.getRealData(4, count * 4)
+        Dim gpkOffsetData() As Byte = data.getRealData(count * 4 + 4, count * 4)
         Dim nameData() As Byte = data.getRealData(count * 8 + 4, data.getSize - count * 8 - 4)
 
         Dim pf As New PackageFile(name)
         Dim t As Integer = 0
         While count > 0
             count -= 1
-            fd.getRealData(buffer, 0, DataConverter.readInt32(lengData, t * 4), 64)
+            fd.getRealData(buffer, 0, DataConverter.readInt32(gpkOffsetData, t * 4), 64)
             Dim ft As String = DataConverter.byte2String(buffer, 0, 64)
             Dim pi As PackageItem
 
@@ -46,31 +46,31 @@ Friend Class GTBGPKFile
 
 
                 pi = New PackageItem
-                pi.name = DataConverter.byte2String(nameData, DataConverter.readInt32(offsetData, t * 4), 128) + ".jpg"
-                pi.itemData = fd.getPartialData(DataConverter.readInt32(lengData, t * 4) + 64, DataConverter.readInt32(buffer, 32))
+                pi.name = DataConverter.byte2String(nameData, DataConverter.readInt32(nameOffsetData, t * 4), 128) + ".jpg"
+                pi.itemData = fd.getPartialData(DataConverter.readInt32(gpkOffsetData, t * 4) + 64, DataConverter.readInt32(buffer, 32))
                 pf.add(pi)
 
             ElseIf ft.StartsWith("BMP") Then
-                fd.getRealData(buffer, 0, DataConverter.readInt32(lengData, t * 4) + 64, 64)
+                fd.getRealData(buffer, 0, DataConverter.readInt32(gpkOffsetData, t * 4) + 64, 64)
 
                 pi = New PackageItem
-                pi.name = DataConverter.byte2String(nameData, DataConverter.readInt32(offsetData, t * 4), 128) + ".bmp"
-                pi.itemData = fd.getPartialData(DataConverter.readInt32(lengData, t * 4) + 64, DataConverter.readInt32(buffer, 2))
+                pi.name = DataConverter.byte2String(nameData, DataConverter.readInt32(nameOffsetData, t * 4), 128) + ".bmp"
+                pi.itemData = fd.getPartialData(DataConverter.readInt32(gpkOffsetData, t * 4) + 64, DataConverter.readInt32(buffer, 2))
                 pf.add(pi)
             ElseIf ft.StartsWith("IF PACKTYPE==0  CUT THIS 64 BYTETHEN REMAKE BMP PACKTYPE=0") Then
-                fd.getRealData(buffer, 0, DataConverter.readInt32(lengData, t * 4) + 64, 64)
+                fd.getRealData(buffer, 0, DataConverter.readInt32(gpkOffsetData, t * 4) + 64, 64)
 
                 pi = New PackageItem
-                pi.name = DataConverter.byte2String(nameData, DataConverter.readInt32(offsetData, t * 4), 128) + ".bmp"
-                pi.itemData = fd.getPartialData(DataConverter.readInt32(lengData, t * 4) + 64, DataConverter.readInt32(buffer, 2))
+                pi.name = DataConverter.byte2String(nameData, DataConverter.readInt32(nameOffsetData, t * 4), 128) + ".bmp"
+                pi.itemData = fd.getPartialData(DataConverter.readInt32(gpkOffsetData, t * 4) + 64, DataConverter.readInt32(buffer, 2))
                 pf.add(pi)
 
             ElseIf ft.StartsWith("PACKBMP+MASK") Then
-                fd.getRealData(buffer, 0, DataConverter.readInt32(lengData, t * 4) + 64, 64)
+                fd.getRealData(buffer, 0, DataConverter.readInt32(gpkOffsetData, t * 4) + 64, 64)
 
                 pi = New PackageItem
-                pi.name = DataConverter.byte2String(nameData, DataConverter.readInt32(offsetData, t * 4), 128) + ".bmp"
-                pi.itemData = fd.getPartialData(DataConverter.readInt32(lengData, t * 4) + 64, DataConverter.readInt32(buffer, 2))
+                pi.name = DataConverter.byte2String(nameData, DataConverter.readInt32(nameOffsetData, t * 4), 128) + ".bmp"
+                pi.itemData = fd.getPartialData(DataConverter.readInt32(gpkOffsetData, t * 4) + 64, DataConverter.readInt32(buffer, 2))
                 pf.add(pi)
             Else
                 br.Close()

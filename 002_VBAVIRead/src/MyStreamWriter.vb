@@ -29,23 +29,23 @@ Public Class MyStreamWriter
         End If
     End Sub
     Public Sub write(ByVal value As String)
-        Dim stream As Byte()
+        Dim bytes As Byte()
         If isUnicode Then
-            stream = DataConverter.uString2Byte(value)
+            bytes = DataConverter.uString2Byte(value)
         Else
-            stream = DataConverter.string2Byte(value)
+            bytes = DataConverter.string2Byte(value)
         End If
         ' The last byte of the converted array is never written, and writeLine does the same.
-        writer.Write(stream, 0, stream.Length - 1)
+        writer.Write(bytes, 0, bytes.Length - 1)
     End Sub
     Public Sub writeLine(ByVal value As String)
-        Dim stream As Byte()
+        Dim bytes As Byte()
         If isUnicode Then
-            stream = DataConverter.uString2Byte(value)
+            bytes = DataConverter.uString2Byte(value)
         Else
-            stream = DataConverter.string2Byte(value)
+            bytes = DataConverter.string2Byte(value)
         End If
-        writer.Write(stream, 0, stream.Length - 1)
+        writer.Write(bytes, 0, bytes.Length - 1)
         writer.Write(crlf, 0, crlf.Length)
     End Sub
     Public Sub writeLine()
