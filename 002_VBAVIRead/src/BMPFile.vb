@@ -23,7 +23,7 @@ Class BMPFile
         If Not DataConverter.readInt16(buf, 26) = 1 Then Return Nothing
         bit = DataConverter.readInt16(buf, 28)
         compression = DataConverter.readInt32(buf, 30)
-        If Not compression = 0 Then Return Nothing
+        If Not compression = VFW32.BI_RGB Then Return Nothing
         If width <= 0 OrElse height <= 0 OrElse offset < 0 Then Return Nothing
         Dim pixelBytes As Double = Math.Floor(CDbl(width) * CDbl(height) * CDbl(Math.Max(bit, 1)) / 8.0)
         If CDbl(offset) + pixelBytes > CDbl(data.getSize) Then Return Nothing
