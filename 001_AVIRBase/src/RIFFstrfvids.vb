@@ -17,7 +17,7 @@ Public Class RIFFstrfvids
         Me.bmpInfoHdr = New BITMAPINFOHEADER(bmpInfoHdr.getBytes, 0)
     End Sub
 
-    Public Sub New(ByVal percent As IProgressionViewer, ByVal fname As String, ByVal reader As IO.BinaryReader, ByVal length As Integer)
+    Public Sub New(ByVal percent As IProgressionViewer, ByVal name As String, ByVal reader As IO.BinaryReader, ByVal length As Integer)
         MyBase.New(percent, reader, length)
     End Sub
 

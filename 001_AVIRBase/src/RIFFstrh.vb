@@ -52,7 +52,7 @@ Public Class RIFFstrh
     ''' length is clamped at 0 and to the bytes left in a seekable stream. For example, length 56
     ''' gives a 64-byte buffer.
     ''' </summary>
-    Public Sub New(ByVal percent As IProgressionViewer, ByVal fname As String, ByVal reader As IO.BinaryReader, ByVal length As Integer)
+    Public Sub New(ByVal percent As IProgressionViewer, ByVal name As String, ByVal reader As IO.BinaryReader, ByVal length As Integer)
         Dim available As Integer = Math.Max(0, length)
         If reader.BaseStream.CanSeek Then
             available = CInt(Math.Min(CLng(available), Math.Max(0L, reader.BaseStream.Length - reader.BaseStream.Position)))

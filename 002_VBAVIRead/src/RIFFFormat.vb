@@ -111,7 +111,7 @@ Public Class RIFFstrc
         readHeader(buffer, offset)
     End Sub
 
-    Public Sub New(ByVal percent As IProgressionViewer, ByVal fname As String, ByVal reader As System.IO.BinaryReader, ByVal length As Integer)
+    Public Sub New(ByVal percent As IProgressionViewer, ByVal name As String, ByVal reader As System.IO.BinaryReader, ByVal length As Integer)
         Dim buf(11) As Byte
         DataConverter.string2Byte("strc", buf, 0)
         DataConverter.writeInt32(buf, 4, length)
@@ -215,7 +215,7 @@ Public Class RIFFstrd
         readHeader(buffer, offset)
     End Sub
 
-    Public Sub New(ByVal percent As IProgressionViewer, ByVal fname As String, ByVal reader As System.IO.BinaryReader, ByVal length As Integer)
+    Public Sub New(ByVal percent As IProgressionViewer, ByVal name As String, ByVal reader As System.IO.BinaryReader, ByVal length As Integer)
         Dim buf(11) As Byte
         DataConverter.string2Byte("strd", buf, 0)
         DataConverter.writeInt32(buf, 4, length)
@@ -320,7 +320,7 @@ Public Class RIFFvpar
     End Sub
 
 
-    Public Sub New(ByVal percent As IProgressionViewer, ByVal fname As String, ByVal reader As System.IO.BinaryReader, ByVal length As Integer)
+    Public Sub New(ByVal percent As IProgressionViewer, ByVal name As String, ByVal reader As System.IO.BinaryReader, ByVal length As Integer)
         Dim buf(19) As Byte
         DataConverter.string2Byte("vpar", buf, 0)
         DataConverter.writeInt32(buf, 4, length)
