@@ -184,8 +184,7 @@ Public Class AVIControlNew
             pbMain.Width = hsbPosition.Width
 
             If mnuFrameSize.Checked Then
-                Dim imgBuf As New System.Drawing.Bitmap(pbMain.Width, pbMain.Height)
-                pbMain.Image = imgBuf
+                pbMain.Image = New System.Drawing.Bitmap(pbMain.Width, pbMain.Height)
                 updScale()
                 updimage()
             ElseIf mnuDecode.Checked Then
@@ -718,7 +717,6 @@ Public Class AVIControlNew
     End Sub
 
     Private Sub mnuInfoChunk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuInfoChunk.Click
-        Dim rll As RIFFLIST = theFile.getInfoChunk
         Dim frm As New frmInfoChunk(theFile.getInfoChunk)
 
         If frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then

@@ -122,7 +122,6 @@ Public Class AVIFileNew
       'Search for extra information: audio structure, information, etc. if available
       Dim idx1 As RIFFidx1 = Nothing
       Dim moviLocation As Long
-      Dim infoData As RIFFLIST
 
       While reader.BaseStream.Position < DataConverter.readUInt32(twelveBytes, 4) + 4
         If reader.Read(lastChunk, 0, 8) <> 8 Then Exit While
@@ -136,8 +135,7 @@ Public Class AVIFileNew
           reader.BaseStream.Seek(-4, IO.SeekOrigin.Current)
 
           If DataConverter.byte2String(sChunk, 0, 4) = "INFO" Then
-            infoData = New RIFFLIST(percent, reader, DataConverter.readInt32(lastChunk, 4), 0)
-            Me.infoChunk = infoData
+            Me.infoChunk = New RIFFLIST(percent, reader, DataConverter.readInt32(lastChunk, 4), 0)
 
           Else
             If DataConverter.byte2String(sChunk, 0, 4) = "movi" Then

@@ -64,9 +64,8 @@ Public Class RIFFfmt
     End Function
 
     Public Overrides Function ToString() As String
-        Dim str As String = MyBase.ToString + _
+        Return MyBase.ToString + _
         vbCrLf + waveformat_extended_tag.ToString
-        Return str
     End Function
 
     Public Function getSize() As Long Implements IRIFFFormat.getSize

@@ -104,9 +104,8 @@ Public Class RIFFidx1
     End Function
 
     Public Overrides Function ToString() As String
-        Dim str As String = "Index chunk (" + getRIFFType + ")" + vbCrLf + _
+        Return "Index chunk (" + getRIFFType + ")" + vbCrLf + _
             "Number of indexes = " + indexes.Count.ToString
-        Return str
 
     End Function
 

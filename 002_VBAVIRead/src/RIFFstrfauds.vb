@@ -44,8 +44,7 @@ Public Class RIFFstrfauds
     End Sub
 
     Public Overrides Function ToString() As String
-        Dim t As String = MyBase.ToString() + vbCrLf + waveformat_extended_tag.ToString
-        Return t
+        Return MyBase.ToString() + vbCrLf + waveformat_extended_tag.ToString
     End Function
 
     Public Overrides Function getSize() As Long
