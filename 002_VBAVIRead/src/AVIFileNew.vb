@@ -174,7 +174,7 @@ Public Class AVIFileNew
               For c = 0 To indx.indexes.Count - 1
 
                 reader.BaseStream.Seek(CType(indx.indexes(c), IndxData).baseOffset, IO.SeekOrigin.Begin)
-                sChunk = newChunkBuffer(reader, CLng(CType(indx.indexes(c), IndxData).length))
+                sChunk = newChunkBuffer(reader, CType(indx.indexes(c), IndxData).length)
                 If sChunk.Length <= 0 Then Exit For
                 reader.Read(sChunk, 0, sChunk.Length)
 
@@ -235,7 +235,7 @@ Public Class AVIFileNew
               Dim c As Integer
               For c = 0 To indx.indexes.Count - 1
                 reader.BaseStream.Seek(CType(indx.indexes(c), IndxData).baseOffset, IO.SeekOrigin.Begin)
-                sChunk = newChunkBuffer(reader, CLng(CType(indx.indexes(c), IndxData).length))
+                sChunk = newChunkBuffer(reader, CType(indx.indexes(c), IndxData).length)
                 If sChunk.Length <= 0 Then Exit For
                 reader.Read(sChunk, 0, sChunk.Length)
 

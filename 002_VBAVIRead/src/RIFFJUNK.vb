@@ -91,7 +91,7 @@ Public Class RIFFJUNK
 
     Public Overrides Function ToString() As String
         Return "JUNK chunk" + vbCrLf + _
-                "Size = " + CInt(junkData.Length).ToString + vbCrLf + _
+                "Size = " + junkData.Length.ToString + vbCrLf + _
                 "String = " + DataConverter.byte2String(junkData, 0, junkData.Length)
     End Function
 
