@@ -878,8 +878,7 @@ Public Class AVIControlNew
     Private Sub mnuICInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuICInfo.Click
         Dim vdstrm As VideoStream = theFile.getVideoStream(0)
         Dim ici As New ICINFO
-        ' &H63646976 is the FOURCC "vidc"
-        If VFW32.ICInfo(&H63646976, DataConverter.readInt32(vdstrm.stmHeader.fccType, 0), ici.getStructure) Then
+        If VFW32.ICInfo(VFW32.ICTYPE_VIDEO, DataConverter.readInt32(vdstrm.stmHeader.fccType, 0), ici.getStructure) Then
             Dim str As String = "fccType = " & ici.fccType & vbCrLf
             str &= "fccHandler = " & ici.fccHandler & vbCrLf
             str &= "dwFlags = " & DataConverter.hexOut(ici.dwFlag) & vbCrLf

@@ -38,8 +38,8 @@ Public Class RIFF00dc
     Public Sub New(ByVal stmNum As Int32, ByVal isKeyFrame As Boolean, ByVal data As IStreamData)
         Me.stmNum = stmNum
         If (isKeyFrame) Then
-            ' 16 is the key-frame value that isKeyFrame, ToString and isThisIndex all test.
-            idxtype = 16
+            ' AVIIF_KEYFRAME is the key-frame value that isKeyFrame, ToString and isThisIndex all test.
+            idxtype = VFW32.AVIIF_KEYFRAME
         Else
             idxtype = 0
         End If
@@ -95,7 +95,7 @@ Public Class RIFF00dc
     End Function
     Public Overrides Function ToString() As String
         Dim Buffer As String
-        If (idxTypeValue = 16) Then Buffer = "Key Frame" Else Buffer = "Delta Frame"
+        If (idxTypeValue = VFW32.AVIIF_KEYFRAME) Then Buffer = "Key Frame" Else Buffer = "Delta Frame"
         ' An empty body marks a drop frame, whatever the key flag says.
         If (getSize() = 8) Then Buffer = "Drop Frame"
         Return "Video frame" & vbNewLine & _
@@ -114,7 +114,7 @@ Public Class RIFF00dc
     End Function
 
     Public Function isKeyFrame() As Boolean Implements IVideoFrame.isKeyFrame
-        Return (idxTypeValue = 16)
+        Return (idxTypeValue = VFW32.AVIIF_KEYFRAME)
     End Function
 
     ''' <summary>
@@ -182,7 +182,7 @@ Public Class RIFF00dc
             If (ix01.offset + baseOffset <> CType(data, FileData).offset) Then Return False
             ' A match also copies the key flag from the index entry.
             If (ix01.isKeyFrame()) Then
-                idxTypeValue = 16
+                idxTypeValue = VFW32.AVIIF_KEYFRAME
             Else
                 idxTypeValue = 0
             End If
