@@ -226,11 +226,11 @@ Public Class AVIControlNew
                 Dim count As Integer = hsbPosition.LargeChange, maxSize As Long = 0
 
                 Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(pbMain.Image)
-                Dim frmList As ArrayList = theFile.getVideoStream(0).VideoFrames, frame As AVIDCFrame
+                Dim frames As ArrayList = theFile.getVideoStream(0).VideoFrames, frame As AVIDCFrame
 
                 'Calculate MAX size
-                For i As Integer = 0 To frmList.Count - 1
-                    frame = frmList.Item(i)
+                For i As Integer = 0 To frames.Count - 1
+                    frame = frames.Item(i)
                     If adjustedPos = 0 Then
                         maxSize = Math.Max(frame.getFrameDataSize, maxSize)
                         count -= 1
@@ -325,8 +325,8 @@ Public Class AVIControlNew
                 Dim normBrush As Brush = New System.Drawing.SolidBrush(bBarColor), keyBrush As Brush = New System.Drawing.SolidBrush(kBarColor)
 
                 adjustedPos = hsbPosition.Value
-                For i As Integer = 0 To frmList.Count - 1
-                    frame = frmList.Item(i)
+                For i As Integer = 0 To frames.Count - 1
+                    frame = frames.Item(i)
                     If adjustedPos = 0 Then
                         Dim barHeight As Integer = frame.getFrameDataSize / maxSize * (pbMain.Height - fnScaleH)
                         If frame.isKeyFrame() Then

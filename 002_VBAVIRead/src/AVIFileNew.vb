@@ -156,10 +156,10 @@ Public Class AVIFileNew
 
       'Retrieve stream data
       For a = 0 To streamList.Length - 1
-        Dim strcType As RIFFstrh = CType(streamList(a).dataList(0), RIFFstrh)
+        Dim streamHeader As RIFFstrh = CType(streamList(a).dataList(0), RIFFstrh)
 
-        If DataConverter.byte2String(strcType.strType, 0, 4) = "vids" Then
-          video = New VideoStream(strcType, CType(streamList(a).dataList(1), RIFFstrfvids))
+        If DataConverter.byte2String(streamHeader.strType, 0, 4) = "vids" Then
+          video = New VideoStream(streamHeader, CType(streamList(a).dataList(1), RIFFstrfvids))
 
           Dim b As Long = 2
           While b < streamList(a).dataList.Count
@@ -194,11 +194,11 @@ Public Class AVIFileNew
                 moviLocation = DataConverter.readInt64(sChunk, 20)
                 Dim d As Integer
                 For d = 32 To sChunk.Length - 1 Step 8
-                  Dim offValue As Integer = DataConverter.readInt32(sChunk, d + 4)
-                  If offValue = &H80000000 Then
+                  Dim sizeValue As Integer = DataConverter.readInt32(sChunk, d + 4)
+                  If sizeValue = &H80000000 Then
                     video.VideoFrames.Add(New AVIDropFrame)
-                  ElseIf offValue <> 0 Then
-                    video.VideoFrames.Add(New AVIDCFrame(New FileData(reader, moviLocation + DataConverter.readUInt32(sChunk, d), offValue And &H7FFFFFFF), (offValue And &H80000000) <> &H80000000))
+                  ElseIf sizeValue <> 0 Then
+                    video.VideoFrames.Add(New AVIDCFrame(New FileData(reader, moviLocation + DataConverter.readUInt32(sChunk, d), sizeValue And &H7FFFFFFF), (sizeValue And &H80000000) <> &H80000000))
                   End If
                 Next
               Next
@@ -220,7 +220,7 @@ Public Class AVIFileNew
             Next
           End If
 
-        ElseIf DataConverter.byte2String(strcType.strType, 0, 4) = "auds" Then
+        ElseIf DataConverter.byte2String(streamHeader.strType, 0, 4) = "auds" Then
           Dim aud As ArrayList = New ArrayList
           Dim audioName As String = Nothing
           Dim b As Long = 2
@@ -255,8 +255,8 @@ Public Class AVIFileNew
                 moviLocation = DataConverter.readInt64(sChunk, 20)
                 Dim d As Integer
                 For d = 32 To sChunk.Length - 1 Step 8
-                  Dim offValue As Integer = DataConverter.readInt32(sChunk, d + 4)
-                  aud.Add(New FileData(reader, moviLocation + DataConverter.readUInt32(sChunk, d), offValue And &H7FFFFFFF))
+                  Dim sizeValue As Integer = DataConverter.readInt32(sChunk, d + 4)
+                  aud.Add(New FileData(reader, moviLocation + DataConverter.readUInt32(sChunk, d), sizeValue And &H7FFFFFFF))
                 Next
               Next
 

@@ -66,14 +66,14 @@ Public Class RIFF00dc
     ''' The size field holds the unpadded length. An odd body gets one zero byte written after it.
     ''' </summary>
     Public Overridable Sub saveChunk(ByVal percent As IProgressionViewer, ByVal reader As BinaryReader, ByVal writer As BinaryWriter) Implements IRIFFFormat.saveChunk
-        Dim dummy(7) As Byte
-        string2Byte(getRIFFType(), dummy, 0)
-        writeUInt32(dummy, 4, data.getSize())
-        writer.Write(dummy, 0, 8)
+        Dim buffer(7) As Byte
+        string2Byte(getRIFFType(), buffer, 0)
+        writeUInt32(buffer, 4, data.getSize())
+        writer.Write(buffer, 0, 8)
         data.saveToFile(writer)
         If ((data.getSize() And 1) = 1) Then
-            dummy(0) = 0
-            writer.Write(dummy, 0, 1)
+            buffer(0) = 0
+            writer.Write(buffer, 0, 1)
         End If
     End Sub
 
@@ -94,14 +94,14 @@ Public Class RIFF00dc
         Return False
     End Function
     Public Overrides Function ToString() As String
-        Dim Buffer As String
-        If (idxTypeValue = VFW32.AVIIF_KEYFRAME) Then Buffer = "Key Frame" Else Buffer = "Delta Frame"
+        Dim frameType As String
+        If (idxTypeValue = VFW32.AVIIF_KEYFRAME) Then frameType = "Key Frame" Else frameType = "Delta Frame"
         ' An empty body marks a drop frame, whatever the key flag says.
-        If (getSize() = 8) Then Buffer = "Drop Frame"
+        If (getSize() = 8) Then frameType = "Drop Frame"
         Return "Video frame" & vbNewLine & _
         "Frame number = " & thisFrame.ToString() & vbNewLine & _
         "Size = " & (getSize() - 8).ToString() & vbNewLine & _
-        "Frame Type = " & Buffer & vbNewLine & _
+        "Frame Type = " & frameType & vbNewLine & _
         "Stream Number = " & stmNum.ToString()
     End Function
 
