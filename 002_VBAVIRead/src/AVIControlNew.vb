@@ -17,8 +17,7 @@ Public Class AVIControlNew
     ''' </summary>
     Const fnScaleH As Integer = 40
     ''' <summary>
-    ''' Minimum spacing in pixels between horizontal grid lines. The frame step ladder in updimage
-    ''' also reuses it as its 20 frame step.
+    ''' Minimum spacing in pixels between horizontal grid lines.
     ''' </summary>
     Const MIN_BAR_INTERVAL As Integer = 20
     Dim fileName As String
@@ -184,8 +183,7 @@ Public Class AVIControlNew
             pbMain.Width = hsbPosition.Width
 
             If mnuFrameSize.Checked Then
-                Dim imgBuf As New System.Drawing.Bitmap(pbMain.Width, pbMain.Height)
-                pbMain.Image = imgBuf
+                pbMain.Image = New System.Drawing.Bitmap(pbMain.Width, pbMain.Height)
                 updScale()
                 updimage()
             ElseIf mnuDecode.Checked Then
@@ -228,11 +226,11 @@ Public Class AVIControlNew
                 Dim count As Integer = hsbPosition.LargeChange, maxSize As Long = 0
 
                 Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(pbMain.Image)
-                Dim frmList As ArrayList = theFile.getVideoStream(0).VideoFrames, frame As AVIDCFrame
+                Dim frames As ArrayList = theFile.getVideoStream(0).VideoFrames, frame As AVIDCFrame
 
                 'Calculate MAX size
-                For i As Integer = 0 To frmList.Count - 1
-                    frame = frmList.Item(i)
+                For i As Integer = 0 To frames.Count - 1
+                    frame = frames.Item(i)
                     If adjustedPos = 0 Then
                         maxSize = Math.Max(frame.getFrameDataSize, maxSize)
                         count -= 1
@@ -300,8 +298,8 @@ Public Class AVIControlNew
                     hSeperator = 5
                 ElseIf hSeperator < 10 Then
                     hSeperator = 10
-                ElseIf hSeperator < MIN_BAR_INTERVAL Then
-                    hSeperator = MIN_BAR_INTERVAL
+                ElseIf hSeperator < 20 Then
+                    hSeperator = 20
                 ElseIf hSeperator < 50 Then
                     hSeperator = 50
                 ElseIf hSeperator < 100 Then
@@ -327,8 +325,8 @@ Public Class AVIControlNew
                 Dim normBrush As Brush = New System.Drawing.SolidBrush(bBarColor), keyBrush As Brush = New System.Drawing.SolidBrush(kBarColor)
 
                 adjustedPos = hsbPosition.Value
-                For i As Integer = 0 To frmList.Count - 1
-                    frame = frmList.Item(i)
+                For i As Integer = 0 To frames.Count - 1
+                    frame = frames.Item(i)
                     If adjustedPos = 0 Then
                         Dim barHeight As Integer = frame.getFrameDataSize / maxSize * (pbMain.Height - fnScaleH)
                         If frame.isKeyFrame() Then
@@ -718,7 +716,6 @@ Public Class AVIControlNew
     End Sub
 
     Private Sub mnuInfoChunk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuInfoChunk.Click
-        Dim rll As RIFFLIST = theFile.getInfoChunk
         Dim frm As New frmInfoChunk(theFile.getInfoChunk)
 
         If frm.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
@@ -880,8 +877,7 @@ Public Class AVIControlNew
     Private Sub mnuICInfo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuICInfo.Click
         Dim vdstrm As VideoStream = theFile.getVideoStream(0)
         Dim ici As New ICINFO
-        ' &H63646976 is the FOURCC "vidc"
-        If VFW32.ICInfo(&H63646976, DataConverter.readInt32(vdstrm.stmHeader.fccType, 0), ici.getStructure) Then
+        If VFW32.ICInfo(VFW32.ICTYPE_VIDEO, DataConverter.readInt32(vdstrm.stmHeader.fccType, 0), ici.getStructure) Then
             Dim str As String = "fccType = " & ici.fccType & vbCrLf
             str &= "fccHandler = " & ici.fccHandler & vbCrLf
             str &= "dwFlags = " & DataConverter.hexOut(ici.dwFlag) & vbCrLf

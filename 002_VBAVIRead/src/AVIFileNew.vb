@@ -122,7 +122,6 @@ Public Class AVIFileNew
       'Search for extra information: audio structure, information, etc. if available
       Dim idx1 As RIFFidx1 = Nothing
       Dim moviLocation As Long
-      Dim infoData As RIFFLIST
 
       While reader.BaseStream.Position < DataConverter.readUInt32(twelveBytes, 4) + 4
         If reader.Read(lastChunk, 0, 8) <> 8 Then Exit While
@@ -136,8 +135,7 @@ Public Class AVIFileNew
           reader.BaseStream.Seek(-4, IO.SeekOrigin.Current)
 
           If DataConverter.byte2String(sChunk, 0, 4) = "INFO" Then
-            infoData = New RIFFLIST(percent, reader, DataConverter.readInt32(lastChunk, 4), 0)
-            Me.infoChunk = infoData
+            Me.infoChunk = New RIFFLIST(percent, reader, DataConverter.readInt32(lastChunk, 4), 0)
 
           Else
             If DataConverter.byte2String(sChunk, 0, 4) = "movi" Then
@@ -158,10 +156,10 @@ Public Class AVIFileNew
 
       'Retrieve stream data
       For a = 0 To streamList.Length - 1
-        Dim strcType As RIFFstrh = CType(streamList(a).dataList(0), RIFFstrh)
+        Dim streamHeader As RIFFstrh = CType(streamList(a).dataList(0), RIFFstrh)
 
-        If DataConverter.byte2String(strcType.strType, 0, 4) = "vids" Then
-          video = New VideoStream(strcType, CType(streamList(a).dataList(1), RIFFstrfvids))
+        If DataConverter.byte2String(streamHeader.strType, 0, 4) = "vids" Then
+          video = New VideoStream(streamHeader, CType(streamList(a).dataList(1), RIFFstrfvids))
 
           Dim b As Long = 2
           While b < streamList(a).dataList.Count
@@ -176,7 +174,7 @@ Public Class AVIFileNew
               For c = 0 To indx.indexes.Count - 1
 
                 reader.BaseStream.Seek(CType(indx.indexes(c), IndxData).baseOffset, IO.SeekOrigin.Begin)
-                sChunk = newChunkBuffer(reader, CLng(CType(indx.indexes(c), IndxData).length))
+                sChunk = newChunkBuffer(reader, CType(indx.indexes(c), IndxData).length)
                 If sChunk.Length <= 0 Then Exit For
                 reader.Read(sChunk, 0, sChunk.Length)
 
@@ -196,11 +194,11 @@ Public Class AVIFileNew
                 moviLocation = DataConverter.readInt64(sChunk, 20)
                 Dim d As Integer
                 For d = 32 To sChunk.Length - 1 Step 8
-                  Dim offValue As Integer = DataConverter.readInt32(sChunk, d + 4)
-                  If offValue = &H80000000 Then
+                  Dim sizeValue As Integer = DataConverter.readInt32(sChunk, d + 4)
+                  If sizeValue = &H80000000 Then
                     video.VideoFrames.Add(New AVIDropFrame)
-                  ElseIf offValue <> 0 Then
-                    video.VideoFrames.Add(New AVIDCFrame(New FileData(reader, moviLocation + DataConverter.readUInt32(sChunk, d), offValue And &H7FFFFFFF), (offValue And &H80000000) <> &H80000000))
+                  ElseIf sizeValue <> 0 Then
+                    video.VideoFrames.Add(New AVIDCFrame(New FileData(reader, moviLocation + DataConverter.readUInt32(sChunk, d), sizeValue And &H7FFFFFFF), (sizeValue And &H80000000) <> &H80000000))
                   End If
                 Next
               Next
@@ -216,13 +214,13 @@ Public Class AVIFileNew
                 If idx1Index.length = 0 Then
                   video.VideoFrames.Add(New AVIDropFrame)
                 Else
-                  video.VideoFrames.Add(New AVIDCFrame(New FileData(reader, moviLocation + idx1Index.startLocation, idx1Index.length), (idx1Index.chunkSubType And 16) = 16 Or video.VideoFrames.Count = 0))
+                  video.VideoFrames.Add(New AVIDCFrame(New FileData(reader, moviLocation + idx1Index.startLocation, idx1Index.length), (idx1Index.chunkSubType And VFW32.AVIIF_KEYFRAME) = VFW32.AVIIF_KEYFRAME Or video.VideoFrames.Count = 0))
                 End If
               End If
             Next
           End If
 
-        ElseIf DataConverter.byte2String(strcType.strType, 0, 4) = "auds" Then
+        ElseIf DataConverter.byte2String(streamHeader.strType, 0, 4) = "auds" Then
           Dim aud As ArrayList = New ArrayList
           Dim audioName As String = Nothing
           Dim b As Long = 2
@@ -237,7 +235,7 @@ Public Class AVIFileNew
               Dim c As Integer
               For c = 0 To indx.indexes.Count - 1
                 reader.BaseStream.Seek(CType(indx.indexes(c), IndxData).baseOffset, IO.SeekOrigin.Begin)
-                sChunk = newChunkBuffer(reader, CLng(CType(indx.indexes(c), IndxData).length))
+                sChunk = newChunkBuffer(reader, CType(indx.indexes(c), IndxData).length)
                 If sChunk.Length <= 0 Then Exit For
                 reader.Read(sChunk, 0, sChunk.Length)
 
@@ -257,8 +255,8 @@ Public Class AVIFileNew
                 moviLocation = DataConverter.readInt64(sChunk, 20)
                 Dim d As Integer
                 For d = 32 To sChunk.Length - 1 Step 8
-                  Dim offValue As Integer = DataConverter.readInt32(sChunk, d + 4)
-                  aud.Add(New FileData(reader, moviLocation + DataConverter.readUInt32(sChunk, d), offValue And &H7FFFFFFF))
+                  Dim sizeValue As Integer = DataConverter.readInt32(sChunk, d + 4)
+                  aud.Add(New FileData(reader, moviLocation + DataConverter.readUInt32(sChunk, d), sizeValue And &H7FFFFFFF))
                 Next
               Next
 

@@ -38,8 +38,8 @@ Public Class RIFF00dc
     Public Sub New(ByVal stmNum As Int32, ByVal isKeyFrame As Boolean, ByVal data As IStreamData)
         Me.stmNum = stmNum
         If (isKeyFrame) Then
-            ' 16 is the key-frame value that isKeyFrame, ToString and isThisIndex all test.
-            idxtype = 16
+            ' AVIIF_KEYFRAME is the key-frame value that isKeyFrame, ToString and isThisIndex all test.
+            idxtype = VFW32.AVIIF_KEYFRAME
         Else
             idxtype = 0
         End If
@@ -66,14 +66,14 @@ Public Class RIFF00dc
     ''' The size field holds the unpadded length. An odd body gets one zero byte written after it.
     ''' </summary>
     Public Overridable Sub saveChunk(ByVal percent As IProgressionViewer, ByVal reader As BinaryReader, ByVal writer As BinaryWriter) Implements IRIFFFormat.saveChunk
-        Dim dummy(7) As Byte
-        string2Byte(getRIFFType(), dummy, 0)
-        writeUInt32(dummy, 4, data.getSize())
-        writer.Write(dummy, 0, 8)
+        Dim buffer(7) As Byte
+        string2Byte(getRIFFType(), buffer, 0)
+        writeUInt32(buffer, 4, data.getSize())
+        writer.Write(buffer, 0, 8)
         data.saveToFile(writer)
         If ((data.getSize() And 1) = 1) Then
-            dummy(0) = 0
-            writer.Write(dummy, 0, 1)
+            buffer(0) = 0
+            writer.Write(buffer, 0, 1)
         End If
     End Sub
 
@@ -94,14 +94,14 @@ Public Class RIFF00dc
         Return False
     End Function
     Public Overrides Function ToString() As String
-        Dim Buffer As String
-        If (idxTypeValue = 16) Then Buffer = "Key Frame" Else Buffer = "Delta Frame"
+        Dim frameType As String
+        If (idxTypeValue = VFW32.AVIIF_KEYFRAME) Then frameType = "Key Frame" Else frameType = "Delta Frame"
         ' An empty body marks a drop frame, whatever the key flag says.
-        If (getSize() = 8) Then Buffer = "Drop Frame"
+        If (getSize() = 8) Then frameType = "Drop Frame"
         Return "Video frame" & vbNewLine & _
         "Frame number = " & thisFrame.ToString() & vbNewLine & _
         "Size = " & (getSize() - 8).ToString() & vbNewLine & _
-        "Frame Type = " & Buffer & vbNewLine & _
+        "Frame Type = " & frameType & vbNewLine & _
         "Stream Number = " & stmNum.ToString()
     End Function
 
@@ -114,7 +114,7 @@ Public Class RIFF00dc
     End Function
 
     Public Function isKeyFrame() As Boolean Implements IVideoFrame.isKeyFrame
-        Return (idxTypeValue = 16)
+        Return (idxTypeValue = VFW32.AVIIF_KEYFRAME)
     End Function
 
     ''' <summary>
@@ -182,7 +182,7 @@ Public Class RIFF00dc
             If (ix01.offset + baseOffset <> CType(data, FileData).offset) Then Return False
             ' A match also copies the key flag from the index entry.
             If (ix01.isKeyFrame()) Then
-                idxTypeValue = 16
+                idxTypeValue = VFW32.AVIIF_KEYFRAME
             Else
                 idxTypeValue = 0
             End If
