@@ -1306,7 +1306,7 @@ Public Class AVIFile
             If temp.isAudioFrame Or temp.isVideoFrame Then
                 entry = New IDX1Data
                 DataConverter.string2Byte(temp.getRIFFType, entry.chunkType, 0)
-                entry.chunkSubType = CType(temp, IIndexable).idxtype
+                entry.dwFlags = CType(temp, IIndexable).idxtype
                 entry.startLocation = i
                 entry.length = DataConverter.uInt2Int(temp.getSize - 8)
                 idx1.addData(entry)

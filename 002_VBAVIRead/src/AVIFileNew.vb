@@ -214,7 +214,7 @@ Public Class AVIFileNew
                 If idx1Index.length = 0 Then
                   video.VideoFrames.Add(New AVIDropFrame)
                 Else
-                  video.VideoFrames.Add(New AVIDCFrame(New FileData(reader, moviLocation + idx1Index.startLocation, idx1Index.length), (idx1Index.chunkSubType And VFW32.AVIIF_KEYFRAME) = VFW32.AVIIF_KEYFRAME Or video.VideoFrames.Count = 0))
+                  video.VideoFrames.Add(New AVIDCFrame(New FileData(reader, moviLocation + idx1Index.startLocation, idx1Index.length), (idx1Index.dwFlags And VFW32.AVIIF_KEYFRAME) = VFW32.AVIIF_KEYFRAME Or video.VideoFrames.Count = 0))
                 End If
               End If
             Next

@@ -292,7 +292,7 @@ Public Class RIFFLIST
                data.getSize - 8 = DirectCast(idx1.indexes(j), IDX1Data).length Then
                 ' if is same chunk as idx1, add chunk type.
 
-                flags = DirectCast(idx1.indexes(j), IDX1Data).chunkSubType ' keyframe only
+                flags = DirectCast(idx1.indexes(j), IDX1Data).dwFlags ' keyframe only
 
                 If data.isVideoFrame Then ' 00xxは種別が0か16の2種類しかないので。
                     DirectCast(data, RIFF00dc).idxType = flags

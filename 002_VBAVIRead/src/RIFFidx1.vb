@@ -34,13 +34,13 @@ Public Class RIFFidx1
             'start of a new RIFF container!
             Dim x As New IDX1Data
             DataConverter.copyBytes(buffer, 0, x.chunkType, 0, 4)
-            x.chunkSubType = DataConverter.readInt32(buffer, 4)
+            x.dwFlags = DataConverter.readInt32(buffer, 4)
             x.startLocation = DataConverter.readUInt32(buffer, 8)
             x.length = DataConverter.readUInt32(buffer, 12)
             If x.length = 0 Then ' MEMENTO 20030107: 
                 'This was earlier not set, but then too many frames would be regarded as 'key-frames' (=>haffazard caching).
                 'On top, some really badly muxed AVI's had incorrectly placed key-frames.. (3av.avi from www.3ivx.com)
-                x.chunkSubType = 0
+                x.dwFlags = 0
             End If
             indexes.Add(x)
         End While
@@ -80,7 +80,7 @@ Public Class RIFFidx1
         buffer = New Byte(15) {}
         For Each x As IDX1Data In indexes
             DataConverter.copyBytes(x.chunkType, 0, buffer, 0, 4)
-            DataConverter.writeInt32(buffer, 4, x.chunkSubType)
+            DataConverter.writeInt32(buffer, 4, x.dwFlags)
             DataConverter.writeUInt32(buffer, 8, (x.startLocation))
             DataConverter.writeUInt32(buffer, 12, (x.length))
             writer.Write(buffer, 0, buffer.Length)
@@ -132,7 +132,7 @@ Public Class IDX1Data
     ''' <summary>4 character code for the subchunk being refered to in this index</summary>
     Public chunkType(3) As Byte
     ''' <summary>Does it represent a Key frame or not?</summary>
-    Public chunkSubType As Int32
+    Public dwFlags As Int32
     ''' <summary>
     ''' This is padded
     ''' </summary>
