@@ -17,7 +17,8 @@ Public Class AVIControlNew
     ''' </summary>
     Const fnScaleH As Integer = 40
     ''' <summary>
-    ''' Minimum spacing in pixels between horizontal grid lines.
+    ''' Minimum spacing in pixels between horizontal grid lines. The frame step ladder in updimage
+    ''' also reuses it as its 20 frame step.
     ''' </summary>
     Const MIN_BAR_INTERVAL As Integer = 20
     Dim fileName As String
@@ -298,8 +299,8 @@ Public Class AVIControlNew
                     hSeperator = 5
                 ElseIf hSeperator < 10 Then
                     hSeperator = 10
-                ElseIf hSeperator < 20 Then
-                    hSeperator = 20
+                ElseIf hSeperator < MIN_BAR_INTERVAL Then
+                    hSeperator = MIN_BAR_INTERVAL
                 ElseIf hSeperator < 50 Then
                     hSeperator = 50
                 ElseIf hSeperator < 100 Then
