@@ -1,5 +1,3 @@
-Imports VB_AVIRead.Windows.Multimedia
-
 Public Class frmFilterList
 
     Public Sub New(ByRef filterList As ArrayList)
