@@ -13,7 +13,7 @@ Public Class HABFile
 
     Private Sub parsePackData(ByVal data As IStreamData, ByVal percent As IProgressionViewer)
         Dim dataList As New System.Collections.ArrayList
-        Dim totalSize As Long = CLng(data.getSize)
+        Dim totalSize As Long = data.getSize
         If totalSize < 32 Then
             Throw New Exception("Error in file format")
         End If
@@ -40,8 +40,8 @@ Public Class HABFile
             If nameOffset < 0 Or nameOffset >= nameSize Then
                 Throw New Exception("Error in file format")
             End If
-            Dim itemStart As Long = CLng(DataConverter.readUInt32(buff, 4)) + offset
-            Dim itemLength As Long = CLng(DataConverter.readUInt32(buff, 8))
+            Dim itemStart As Long = DataConverter.readUInt32(buff, 4) + offset
+            Dim itemLength As Long = DataConverter.readUInt32(buff, 8)
             If itemStart < 0 Or itemLength < 0 OrElse itemStart + itemLength > totalSize Then
                 Throw New Exception("Error in file format")
             End If

@@ -51,8 +51,8 @@ Public Class SRBFile
                 wfx.wFormatTag = 8321
                 dataL = New ArrayList
                 ' The first 16 bytes of each entry's data are skipped.
-                start = CLng(DataConverter.readUInt32(readbuf, 4)) + 16
-                len = CLng(DataConverter.readUInt32(readbuf, 8)) - 16
+                start = DataConverter.readUInt32(readbuf, 4) + 16
+                len = DataConverter.readUInt32(readbuf, 8) - 16
                 If len > total - start Then len = total - start
                 ' Trimmed to whole 16384-byte blocks. An entry shorter than one block is dropped.
                 len = len - (len Mod wfx.nBlockAlign)

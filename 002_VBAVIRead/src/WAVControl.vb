@@ -122,9 +122,7 @@ Public Class WAVControl
     ''' True only when WAVFile recognises the buffer from offset 0.
     ''' </summary>
     Public Shared Function support(ByVal buffer As Byte()) As Boolean
-        Dim supported As Boolean = False
-        supported = supported Or WAVFile.isThisSupported(buffer, 0)
-        Return supported
+        Return WAVFile.isThisSupported(buffer, 0)
     End Function
 
     Private Sub WAVControl_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged
@@ -167,7 +165,7 @@ Public Class WAVControl
         End If
 
         While channel < format.nChannels
-            data = audio.getData(channel, hsbPosition.Value, hsbPosition.Value + CInt(hsbPosition.LargeChange))
+            data = audio.getData(channel, hsbPosition.Value, hsbPosition.Value + hsbPosition.LargeChange)
             ' Bands share the height above the scale strip. With a 300-pixel box and 2 channels,
             ' (300 - 20) / 2 = 140, so the centre lines sit at y = 70 and y = 210.
             iPerChannel = (pbMain.Height - scaleheight) / format.nChannels

@@ -218,7 +218,6 @@ Public Class frmAudioStreams
         ' Test to see whether the mouse is actually within the Form
         If (mouseInForm() And blnDragDrop) Then
 
-            Dim strFileNames As String = "" ' to store the file name that is dropped
             Dim obj As Object ' temp object to get the data from the DragEventArgs
             ' This reads the Unicode list "FileNameW", although DragEnter tested for "FileName".
             obj = dropSource.Data.GetData("FileNameW") 'get the "FileNameW" file list (for unicode file names)
@@ -227,8 +226,7 @@ Public Class frmAudioStreams
             Dim strFileName As String
             For Each strFileName In strFileNameList
                 ' For each filename in the list, read the file
-                strFileNames = strFileName
-                readFile(strFileNames)
+                readFile(strFileName)
             Next
         End If
         ' Cleared on every leave, so a later leave without a new DragEnter reads nothing.

@@ -9,7 +9,7 @@ Partial Class frmSaveAudio
     Friend WithEvents btnBrowse As System.Windows.Forms.Button
 
     'Form overrides dispose to clean up the component list.
-    Protected Overloads Overrides Sub Dispose(ByVal disposing As [Boolean])
+    Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
             If Not (components Is Nothing) Then
                 components.Dispose()
