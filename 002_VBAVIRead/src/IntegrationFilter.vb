@@ -75,10 +75,10 @@ Public Class IntegrationFilter
             Me.bufferPtr += 1
             If Me.bufferPtr >= Me.buffer.Length Then Me.bufferPtr -= Me.buffer.Length
 
-            If (newData > 2147483647) Then
-                data = 2147483647
-            ElseIf (newData < -2147483648) Then
-                data = -2147483648
+            If (newData > Integer.MaxValue) Then
+                data = Integer.MaxValue
+            ElseIf (newData < Integer.MinValue) Then
+                data = Integer.MinValue
             Else
                 data = CInt(newData)
             End If

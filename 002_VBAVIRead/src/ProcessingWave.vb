@@ -145,7 +145,7 @@ Public Class DynamicRangeFilter
                 ' Integer.MaxValue stays Integer.MaxValue, then scales the sample to that target.
                 ' For example, with threshold 1e9, thresholdVolume 1.5e9 and peak 1e9, the gain is
                 ' 1.5.
-                maa = daa / maxValue * (Integer.MaxValue - CInt((2147483647 - maxValue) / (Integer.MaxValue - threshold) * (Integer.MaxValue - thresholdVolume)))
+                maa = daa / maxValue * (Integer.MaxValue - CInt((Integer.MaxValue - maxValue) / (Integer.MaxValue - threshold) * (Integer.MaxValue - thresholdVolume)))
             Else
                 ' Fixed gain at or below threshold. For example, threshold 1000 and
                 ' thresholdVolume 2000 give a gain of 2.
@@ -295,7 +295,7 @@ Public Class DynamicRangeControlFilter
             If maxValue > Me.threshold Then
                 ' Divides by the same peak-to-target mapping that DynamicRangeFilter multiplies
                 ' by, so a target of thresholdVolume is brought back toward threshold.
-                maa = daa / (Integer.MaxValue - CInt((2147483647 - maxValue) / (Integer.MaxValue - threshold) * (Integer.MaxValue - thresholdVolume))) * Me.maxValue
+                maa = daa / (Integer.MaxValue - CInt((Integer.MaxValue - maxValue) / (Integer.MaxValue - threshold) * (Integer.MaxValue - thresholdVolume))) * Me.maxValue
             Else
                 ' Inverse fixed gain. For example, threshold 1000 and thresholdVolume 2000 give a
                 ' gain of 0.5.

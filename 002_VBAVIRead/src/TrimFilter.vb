@@ -90,9 +90,9 @@ Public Class TrimFilter
             If bufferptr >= Me.buffer.Length Then
                 bufferptr = bufferptr - Me.buffer.Length
             End If
-            If tmp64 > &H7FFFFFFFL Then
+            If tmp64 > Integer.MaxValue Then
                 tmp32 = Integer.MaxValue
-            ElseIf tmp64 < -&H80000000L Then
+            ElseIf tmp64 < Integer.MinValue Then
                 tmp32 = Integer.MinValue
             Else
                 tmp32 = CInt(tmp64)

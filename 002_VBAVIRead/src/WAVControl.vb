@@ -342,7 +342,7 @@ Public Class WAVControl
         Try
             ' The level is scaled the same way, taken as a fraction of Maximum, and applied to
             ' Int32.MaxValue. A full-scale level gives 2147483647.
-            Dim filter As IAudioFilter = New NormalizationFilter(percent, theStream, CInt((lvlSetting.hsbLevel.Value - 1 + lvlSetting.hsbLevel.LargeChange) / lvlSetting.hsbLevel.Maximum * 2147483647))
+            Dim filter As IAudioFilter = New NormalizationFilter(percent, theStream, CInt((lvlSetting.hsbLevel.Value - 1 + lvlSetting.hsbLevel.LargeChange) / lvlSetting.hsbLevel.Maximum * Integer.MaxValue))
         Catch exc As Exception
             MessageBox.Show(exc.Message)
         End Try
