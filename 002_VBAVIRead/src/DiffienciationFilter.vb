@@ -66,24 +66,24 @@ Public Class DiffienciationFilter
         ptr = 0
         dp = 0
         While ptr < buffer.Length
-            Dim i As Integer = DataConverter.readInt32(buffer, ptr)
+            Dim sample As Integer = DataConverter.readInt32(buffer, ptr)
             ptr = ptr + 4
             ' The Long difference cannot overflow and is clamped below. Example: 2147483647 - (-2)
             ' = 2147483649 becomes Int32.MaxValue.
-            Dim r As Long = CLng(i) - CLng(Me.buffer(bufferPtr))
-            Me.buffer(bufferPtr) = i
+            Dim r As Long = CLng(sample) - CLng(Me.buffer(bufferPtr))
+            Me.buffer(bufferPtr) = sample
             bufferPtr = bufferPtr + 1
             If bufferPtr >= Me.buffer.Length Then
                 bufferPtr = bufferPtr - Me.buffer.Length
             End If
             If r > Int32.MaxValue Then
-                i = Int32.MaxValue
+                sample = Int32.MaxValue
             ElseIf r < Int32.MinValue Then
-                i = Int32.MinValue
+                sample = Int32.MinValue
             Else
-                i = CInt(r)
+                sample = CInt(r)
             End If
-            DataConverter.writeInt32(temp, dp, i)
+            DataConverter.writeInt32(temp, dp, sample)
             dp = dp + 4
         End While
         Return temp

@@ -131,36 +131,36 @@ Public Class DynamicRangeFilter
         ReDim output(0 To buffer.Length - 1)
         Dim i As Integer = 0
         Dim ptr As Integer = 0
-        Dim daa As Integer
-        Dim maa As Long
+        Dim sample As Integer
+        Dim scaled As Long
         ' Each 4 bytes form one sample, so the buffer length must be a multiple of 4.
         While i < buffer.Length
-            daa = DataConverter.readInt32(buffer, i)
+            sample = DataConverter.readInt32(buffer, i)
             i += 4
             ' The sample enters the window before the gain is chosen, so it counts toward the peak
             ' used to scale it.
-            addData(daa)
+            addData(sample)
             If maxValue > Me.threshold Then
                 ' Maps the peak linearly so that threshold becomes thresholdVolume and
                 ' Integer.MaxValue stays Integer.MaxValue, then scales the sample to that target.
                 ' For example, with threshold 1e9, thresholdVolume 1.5e9 and peak 1e9, the gain is
                 ' 1.5.
-                maa = daa / maxValue * (Integer.MaxValue - CInt((Integer.MaxValue - maxValue) / (Integer.MaxValue - threshold) * (Integer.MaxValue - thresholdVolume)))
+                scaled = sample / maxValue * (Integer.MaxValue - CInt((Integer.MaxValue - maxValue) / (Integer.MaxValue - threshold) * (Integer.MaxValue - thresholdVolume)))
             Else
                 ' Fixed gain at or below threshold. For example, threshold 1000 and
                 ' thresholdVolume 2000 give a gain of 2.
-                maa = daa / threshold * thresholdVolume
+                scaled = sample / threshold * thresholdVolume
             End If
-            ' The Double result is rounded into the Long maa. Values outside the Int32 range are
+            ' The Double result is rounded into the Long scaled. Values outside the Int32 range are
             ' clamped instead of overflowing.
-            If maa > Integer.MaxValue Then
-                daa = Integer.MaxValue
-            ElseIf maa < Integer.MinValue Then
-                daa = Integer.MinValue
+            If scaled > Integer.MaxValue Then
+                sample = Integer.MaxValue
+            ElseIf scaled < Integer.MinValue Then
+                sample = Integer.MinValue
             Else
-                daa = maa
+                sample = scaled
             End If
-            DataConverter.writeInt32(output, ptr, daa)
+            DataConverter.writeInt32(output, ptr, sample)
             ptr += 4
         End While
         Return output
@@ -287,30 +287,30 @@ Public Class DynamicRangeControlFilter
         ReDim output(0 To buffer.Length - 1)
         Dim i As Integer = 0
         Dim ptr As Integer = 0
-        Dim daa As Integer
-        Dim maa As Long
+        Dim sample As Integer
+        Dim scaled As Long
         While i < buffer.Length
-            daa = DataConverter.readInt32(buffer, i)
+            sample = DataConverter.readInt32(buffer, i)
             i += 4
             If maxValue > Me.threshold Then
                 ' Divides by the same peak-to-target mapping that DynamicRangeFilter multiplies
                 ' by, so a target of thresholdVolume is brought back toward threshold.
-                maa = daa / (Integer.MaxValue - CInt((Integer.MaxValue - maxValue) / (Integer.MaxValue - threshold) * (Integer.MaxValue - thresholdVolume))) * Me.maxValue
+                scaled = sample / (Integer.MaxValue - CInt((Integer.MaxValue - maxValue) / (Integer.MaxValue - threshold) * (Integer.MaxValue - thresholdVolume))) * Me.maxValue
             Else
                 ' Inverse fixed gain. For example, threshold 1000 and thresholdVolume 2000 give a
                 ' gain of 0.5.
-                maa = daa / thresholdVolume * threshold
+                scaled = sample / thresholdVolume * threshold
             End If
-            If maa > Integer.MaxValue Then
-                daa = Integer.MaxValue
-            ElseIf maa < Integer.MinValue Then
-                daa = Integer.MinValue
+            If scaled > Integer.MaxValue Then
+                sample = Integer.MaxValue
+            ElseIf scaled < Integer.MinValue Then
+                sample = Integer.MinValue
             Else
-                daa = maa
+                sample = scaled
             End If
             ' The clamped output sample is what enters the peak window.
-            addData(daa)
-            DataConverter.writeInt32(output, ptr, daa)
+            addData(sample)
+            DataConverter.writeInt32(output, ptr, sample)
             ptr += 4
         End While
         Return output

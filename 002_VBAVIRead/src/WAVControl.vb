@@ -151,8 +151,8 @@ Public Class WAVControl
     End Sub
     Private Sub updImage()
         Dim g As Graphics = Graphics.FromImage(pbMain.Image)
-        Dim audio As AudioStream = theStream, data As Byte(), format As WAVEFORMATEX = theStream.getFormat, iPerChannel As Integer, offset As Integer, bandHeight As Integer
-        Dim lineColor As New Pen(wavColor), channel As Integer = 0, i As Integer
+        Dim audio As AudioStream = theStream, data As Byte(), format As WAVEFORMATEX = theStream.getFormat, iPerChannel As Integer, offset As Integer, centerY As Integer
+        Dim linePen As New Pen(wavColor), channel As Integer = 0, i As Integer
 
         'clear the background
         g.FillRectangle(New SolidBrush(Me.bgColor), 0, 0, pbMain.Width, pbMain.Height)
@@ -170,13 +170,13 @@ Public Class WAVControl
             ' (300 - 20) / 2 = 140, so the centre lines sit at y = 70 and y = 210.
             iPerChannel = (pbMain.Height - scaleheight) / format.nChannels
             offset = iPerChannel * channel
-            bandHeight = (iPerChannel) / 2 + offset
+            centerY = (iPerChannel) / 2 + offset
             i = 0
             While i * 4 < data.Length
                 ' Each 4-byte value in data becomes one pixel column at x = i, read as a signed
                 ' 32-bit sample. Dividing by 2^32 maps the full range to half a band up or down:
                 ' with iPerChannel = 140, a sample of 2^31 draws 70 pixels from the centre line.
-                g.DrawLine(lineColor, i, bandHeight, i, bandHeight + CInt(DataConverter.readInt32(data, i * 4) / 2 ^ 32 * iPerChannel))
+                g.DrawLine(linePen, i, centerY, i, centerY + CInt(DataConverter.readInt32(data, i * 4) / 2 ^ 32 * iPerChannel))
                 i += 1
             End While
             channel += 1
@@ -209,16 +209,16 @@ Public Class WAVControl
     Private Sub mnuFilter_PopUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFilter.Popup
         'set if an option is enabled
         mnuLPCMRead.Enabled = (theStream.getFormat.wFormatTag = 1) And Not (theStream.getFormat.wBitsPerSamples = 32)
-        Dim fieldEnabled As Boolean = (theStream.getFormat.wFormatTag = 1) And (theStream.getFormat.wBitsPerSamples = 32)
-        mnuLPCM24Write.Enabled = fieldEnabled
-        mnuLPCM20Write.Enabled = fieldEnabled
-        mnuLPCM16Write.Enabled = fieldEnabled
-        mnuLPCM8Write.Enabled = fieldEnabled
-        mnuDRFilter.Enabled = fieldEnabled
-        mnuDRCFilter.Enabled = fieldEnabled
-        mnuNormalize.Enabled = fieldEnabled
-        mnuDiffiential.Enabled = fieldEnabled
-        mnuIntegral.Enabled = fieldEnabled
+        Dim is32bitLPCM As Boolean = (theStream.getFormat.wFormatTag = 1) And (theStream.getFormat.wBitsPerSamples = 32)
+        mnuLPCM24Write.Enabled = is32bitLPCM
+        mnuLPCM20Write.Enabled = is32bitLPCM
+        mnuLPCM16Write.Enabled = is32bitLPCM
+        mnuLPCM8Write.Enabled = is32bitLPCM
+        mnuDRFilter.Enabled = is32bitLPCM
+        mnuDRCFilter.Enabled = is32bitLPCM
+        mnuNormalize.Enabled = is32bitLPCM
+        mnuDiffiential.Enabled = is32bitLPCM
+        mnuIntegral.Enabled = is32bitLPCM
     End Sub
     ''' <summary>
     ''' Every filter handler follows the same order. It resets the shared progress viewer, disables

@@ -47,14 +47,14 @@ Partial Public Class WAVFile
 
     Private Sub readFile(ByVal reader As System.IO.BinaryReader, ByVal percent As IProgressionViewer)
         ' Holds the 12-byte RIFF header: "RIFF" at 0, the RIFF size at 4, and the form type at 8.
-        Dim dwFourCC(11) As Byte
+        Dim header(11) As Byte
         Me.reader = reader
         percent.resetPercentage("Loading (Esc to cancel)... ", System.Drawing.Color.Violet)
         Try
             percent.changePercentage(reader.BaseStream.Position, reader.BaseStream.Length)
-            reader.Read(dwFourCC, 0, 12)
+            reader.Read(header, 0, 12)
             ' only detect WAV file
-            If Not WAVFile.isThisSupported(dwFourCC, 0) Then
+            If Not WAVFile.isThisSupported(header, 0) Then
                 ' The reader is closed before throwing so a rejected file is not left open.
                 reader.Close()
                 Throw New System.Exception("Error in file format")
@@ -62,7 +62,7 @@ Partial Public Class WAVFile
             ' Rewinds to offset 8, the form type. The RIFF size read from bytes 4 to 7 is passed
             ' in separately.
             reader.BaseStream.Seek(8, IO.SeekOrigin.Begin)
-            Me.chunkList.Add(New RIFFWAV(percent, reader, DataConverter.readInt32(dwFourCC, 4)))
+            Me.chunkList.Add(New RIFFWAV(percent, reader, DataConverter.readInt32(header, 4)))
             If percent.isCancelled Then Return ' User cancelled, discard everything and return
         Catch ioe As System.IO.IOException
             reader.Close()
