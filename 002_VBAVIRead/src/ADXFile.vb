@@ -12,19 +12,19 @@ Public Class ADXFile
         parseADXData(data, percent)
     End Sub
     Private Sub parseADXData(ByVal data As IStreamData, ByVal percent As IProgressionViewer)
-        Dim pcr() As Byte
+        Dim hdr() As Byte
         Dim dataoff As Integer
         Dim frameSamples As Integer
         format = New WAVEFORMATEX
         percent.resetPercentage("Parsing ADX data", Color.CadetBlue)
         percent.changePercentage(0, data.getSize())
-        pcr = data.getRealData(0, 16)
-        If (pcr.Length < 16 OrElse pcr(0) <> &H80 OrElse pcr(1) <> 0) Then
+        hdr = data.getRealData(0, 16)
+        If (hdr.Length < 16 OrElse hdr(0) <> &H80 OrElse hdr(1) <> 0) Then
             Throw New Exception("Error in file format")
         End If
         ' The field at offset 2 counts the bytes after itself and the two before, so the data
         ' starts 4 bytes later; 28 gives 32 (&H20).
-        dataoff = (readMInt16(pcr, 2) And &HFFFF) + 4
+        dataoff = (readMInt16(hdr, 2) And &HFFFF) + 4
         If (dataoff < 22 OrElse dataoff > data.getSize()) Then
             Throw New Exception("Error in file format")
         End If
@@ -32,15 +32,15 @@ Public Class ADXFile
             Throw New Exception("Error in file format")
         End If
         ' A frame holds a 2-byte scale and then the samples; 18 bytes of 4-bit samples give 32.
-        If (pcr(6) = 0 OrElse pcr(5) <= 2 OrElse pcr(7) = 0) Then
+        If (hdr(6) = 0 OrElse hdr(5) <= 2 OrElse hdr(7) = 0) Then
             Throw New Exception("Error in coding format")
         End If
-        frameSamples = (pcr(5) - 2) * 8 \ pcr(6)
+        frameSamples = (hdr(5) - 2) * 8 \ hdr(6)
         format.wFormatTag = &H2080
-        format.nChannels = pcr(7)
-        format.nSamplesPerSec = readMInt32(pcr, 8)
+        format.nChannels = hdr(7)
+        format.nSamplesPerSec = readMInt32(hdr, 8)
         ' One frame of every channel makes a block: 18 bytes and 2 channels give 36.
-        format.nBlockAlign = pcr(5) * format.nChannels
+        format.nBlockAlign = hdr(5) * format.nChannels
         format.nAvgBytesPerSec = CInt(CLng(format.nSamplesPerSec) * format.nBlockAlign \ frameSamples)
         format.wBitsPerSamples = 0
         format.cbSize = 0
@@ -51,12 +51,12 @@ Public Class ADXFile
     ''' The index is ignored, since there is only one stream.
     ''' </summary>
     Public Function getAudioStream(ByVal index As Integer) As AudioStream Implements IAudioFile.getAudioStream
-        Dim tmp As AudioStream
-        Dim tmp2 As New ArrayList
-        tmp2.Add(data)
-        tmp = New AudioStream(format, tmp2, False)
-        tmp.isVBR = False
-        Return tmp
+        Dim stm As AudioStream
+        Dim list As New ArrayList
+        list.Add(data)
+        stm = New AudioStream(format, list, False)
+        stm.isVBR = False
+        Return stm
     End Function
 
     Public Function getAudioStreamCount() As Integer Implements IAudioFile.getAudioStreamCount

@@ -14,17 +14,17 @@ Public Class PSSAFile
     End Sub
     Private Sub parsePSSAData(ByVal data As IStreamData, ByVal percent As IProgressionViewer)
         Dim offset As Long
-        Dim pcr() As Byte
+        Dim hdr() As Byte
         Dim dataoff As Integer
         offset = 0
         format = New WAVEFORMATEX
         percent.resetPercentage("Parsing ADX data", Color.CadetBlue)
         percent.changePercentage(0, data.getSize())
-        pcr = data.getRealData(offset, 8)
-        If (byte2String(pcr, 0, 4) <> "SShd") Then
+        hdr = data.getRealData(offset, 8)
+        If (byte2String(hdr, 0, 4) <> "SShd") Then
             Throw New Exception("Error in file format")
         End If
-        Dim hdrLen As Integer = readInt32(pcr, 4)
+        Dim hdrLen As Integer = readInt32(hdr, 4)
         ' At least 16 bytes are needed for the fields at 0, 4, 8 and 12. The upper bound keeps
         ' hdrLen + 16 from overflowing.
         If (hdrLen < 16 OrElse hdrLen > Integer.MaxValue - 16 OrElse CLng(hdrLen) + 16 > data.getSize()) Then
@@ -35,37 +35,37 @@ Public Class PSSAFile
         ' length. For hdrLen 24 that gives 40.
         dataoff = dataoff + 8 + 8
         ' The last 8 bytes read are the "SSbd" tag and the data length.
-        pcr = data.getRealData(offset + 8, hdrLen + 8)
+        hdr = data.getRealData(offset + 8, hdrLen + 8)
 
-        If (byte2String(pcr, pcr.Length - 8, 4) <> "SSbd") Then
+        If (byte2String(hdr, hdr.Length - 8, 4) <> "SSbd") Then
             Throw New Exception("Error in file format")
         End If
-        If (readInt32(pcr, 0) <> 16) Then
+        If (readInt32(hdr, 0) <> 16) Then
             Throw New Exception("Error in coding format")
         End If
         format.wFormatTag = 8321
-        format.nChannels = readInt32(pcr, 8)
-        format.nSamplesPerSec = readInt32(pcr, 4)
+        format.nChannels = readInt32(hdr, 8)
+        format.nSamplesPerSec = readInt32(hdr, 4)
         format.nAvgBytesPerSec = (format.nSamplesPerSec * format.nChannels * 8) \ 14
         ' Field 12 is a byte count per channel, not a count of 16-byte units as in the import
         ' dialog.
-        format.nBlockAlign = format.nChannels * readInt32(pcr, 12)
+        format.nBlockAlign = format.nChannels * readInt32(hdr, 12)
         format.wBitsPerSamples = 0
         format.cbSize = 0
         format.size = 18
-        Me.data = data.getPartialData(dataoff, readInt32(pcr, pcr.Length - 4))
+        Me.data = data.getPartialData(dataoff, readInt32(hdr, hdr.Length - 4))
 
     End Sub
     ''' <summary>
     ''' The index is ignored, since there is only one stream.
     ''' </summary>
     Public Function getAudioStream(ByVal index As Integer) As AudioStream Implements IAudioFile.getAudioStream
-        Dim tmp As AudioStream
-        Dim tmp2 As New ArrayList
-        tmp2.Add(data)
-        tmp = New AudioStream(format, tmp2, False)
-        tmp.isVBR = False
-        Return tmp
+        Dim stm As AudioStream
+        Dim list As New ArrayList
+        list.Add(data)
+        stm = New AudioStream(format, list, False)
+        stm.isVBR = False
+        Return stm
     End Function
 
     Public Function getAudioStreamCount() As Integer Implements IAudioFile.getAudioStreamCount

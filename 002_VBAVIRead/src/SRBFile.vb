@@ -17,9 +17,9 @@ Public Class SRBFile
         Dim dataL As ArrayList
         Dim wfx As WAVEFORMATEX
         Dim readbuf() As Byte
-        Dim index, offset, dSize As Int32
+        Dim index, entryCount, dSize As Int32
         Dim len, start As Long
-        Dim temp, newItem As AudioItem
+        Dim newItem As AudioItem
         Dim total As Long = data.getSize
         ' Data shorter than the header gives an empty item list instead of an exception.
         readbuf = data.getRealData(0, 32)
@@ -30,15 +30,14 @@ Public Class SRBFile
         fileSize = DataConverter.readUInt32(readbuf, 8)
         dSize = DataConverter.readInt16(readbuf, 22)
         ' The entry count. A negative value read from the 16-bit field skips the loop.
-        offset = DataConverter.readInt16(readbuf, 26)
-        For index = 0 To offset - 1
+        entryCount = DataConverter.readInt16(readbuf, 26)
+        For index = 0 To entryCount - 1
             ' Stops before reading an entry that would pass the end of the data. For example,
             ' entry 2 spans bytes 64 to 79, so it needs total >= 80.
             If 32 + (CLng(index) + 1) * 16 > total Then Exit For
             readbuf = data.getRealData(32 + (index * 16), 16)
             If readbuf Is Nothing OrElse readbuf.Length < 16 Then Exit For
             If readbuf(0) = 4 Then ' This item is an audio stream
-                newItem = New AudioItem
                 wfx = New WAVEFORMATEX
                 wfx.cbSize = 0
                 wfx.nSamplesPerSec = DataConverter.readUInt16(readbuf, 14)
@@ -59,12 +58,12 @@ Public Class SRBFile
                 If len > 0 Then
                     dataL.Add(New FilteredData(data.getPartialData(start, len)))
                     ast = New AudioStream(wfx, dataL, False)
-                    temp = New AudioItem
-                    temp.itemData = ast
+                    newItem = New AudioItem
+                    newItem.itemData = ast
                     ' Named from the entry index, for example "Audio007", so numbers skip where
                     ' entries were not audio.
-                    temp.name = "Audio" + index.ToString("000")
-                    audioList.Add(temp)
+                    newItem.name = "Audio" + index.ToString("000")
+                    audioList.Add(newItem)
                 End If
             End If
         Next

@@ -15,7 +15,7 @@ Public Class frmLevel
 
 #End Region
 
-    Private Sub HScrollBar1_Scroll(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles hsbLevel.Scroll
+    Private Sub hsbLevel_Scroll(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles hsbLevel.Scroll
         'update value label
         updValue()
     End Sub
