@@ -122,9 +122,7 @@ Public Class WAVControl
     ''' True only when WAVFile recognises the buffer from offset 0.
     ''' </summary>
     Public Shared Function support(ByVal buffer As Byte()) As Boolean
-        Dim supported As Boolean = False
-        supported = supported Or WAVFile.isThisSupported(buffer, 0)
-        Return supported
+        Return WAVFile.isThisSupported(buffer, 0)
     End Function
 
     Private Sub WAVControl_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SizeChanged
@@ -153,8 +151,8 @@ Public Class WAVControl
     End Sub
     Private Sub updImage()
         Dim g As Graphics = Graphics.FromImage(pbMain.Image)
-        Dim audio As AudioStream = theStream, data As Byte(), format As WAVEFORMATEX = theStream.getFormat, iPerChannel As Integer, offset As Integer, bandHeight As Integer
-        Dim lineColor As New Pen(wavColor), channel As Integer = 0, i As Integer
+        Dim audio As AudioStream = theStream, data As Byte(), format As WAVEFORMATEX = theStream.getFormat, iPerChannel As Integer, offset As Integer, centerY As Integer
+        Dim linePen As New Pen(wavColor), channel As Integer = 0, i As Integer
 
         'clear the background
         g.FillRectangle(New SolidBrush(Me.bgColor), 0, 0, pbMain.Width, pbMain.Height)
@@ -167,18 +165,18 @@ Public Class WAVControl
         End If
 
         While channel < format.nChannels
-            data = audio.getData(channel, hsbPosition.Value, hsbPosition.Value + CInt(hsbPosition.LargeChange))
+            data = audio.getData(channel, hsbPosition.Value, hsbPosition.Value + hsbPosition.LargeChange)
             ' Bands share the height above the scale strip. With a 300-pixel box and 2 channels,
             ' (300 - 20) / 2 = 140, so the centre lines sit at y = 70 and y = 210.
             iPerChannel = (pbMain.Height - scaleheight) / format.nChannels
             offset = iPerChannel * channel
-            bandHeight = (iPerChannel) / 2 + offset
+            centerY = (iPerChannel) / 2 + offset
             i = 0
             While i * 4 < data.Length
                 ' Each 4-byte value in data becomes one pixel column at x = i, read as a signed
                 ' 32-bit sample. Dividing by 2^32 maps the full range to half a band up or down:
                 ' with iPerChannel = 140, a sample of 2^31 draws 70 pixels from the centre line.
-                g.DrawLine(lineColor, i, bandHeight, i, bandHeight + CInt(DataConverter.readInt32(data, i * 4) / 2 ^ 32 * iPerChannel))
+                g.DrawLine(linePen, i, centerY, i, centerY + CInt(DataConverter.readInt32(data, i * 4) / 2 ^ 32 * iPerChannel))
                 i += 1
             End While
             channel += 1
@@ -211,16 +209,16 @@ Public Class WAVControl
     Private Sub mnuFilter_PopUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuFilter.Popup
         'set if an option is enabled
         mnuLPCMRead.Enabled = (theStream.getFormat.wFormatTag = 1) And Not (theStream.getFormat.wBitsPerSamples = 32)
-        Dim fieldEnabled As Boolean = (theStream.getFormat.wFormatTag = 1) And (theStream.getFormat.wBitsPerSamples = 32)
-        mnuLPCM24Write.Enabled = fieldEnabled
-        mnuLPCM20Write.Enabled = fieldEnabled
-        mnuLPCM16Write.Enabled = fieldEnabled
-        mnuLPCM8Write.Enabled = fieldEnabled
-        mnuDRFilter.Enabled = fieldEnabled
-        mnuDRCFilter.Enabled = fieldEnabled
-        mnuNormalize.Enabled = fieldEnabled
-        mnuDiffiential.Enabled = fieldEnabled
-        mnuIntegral.Enabled = fieldEnabled
+        Dim is32bitLPCM As Boolean = (theStream.getFormat.wFormatTag = 1) And (theStream.getFormat.wBitsPerSamples = 32)
+        mnuLPCM24Write.Enabled = is32bitLPCM
+        mnuLPCM20Write.Enabled = is32bitLPCM
+        mnuLPCM16Write.Enabled = is32bitLPCM
+        mnuLPCM8Write.Enabled = is32bitLPCM
+        mnuDRFilter.Enabled = is32bitLPCM
+        mnuDRCFilter.Enabled = is32bitLPCM
+        mnuNormalize.Enabled = is32bitLPCM
+        mnuDiffiential.Enabled = is32bitLPCM
+        mnuIntegral.Enabled = is32bitLPCM
     End Sub
     ''' <summary>
     ''' Every filter handler follows the same order. It resets the shared progress viewer, disables
@@ -344,7 +342,7 @@ Public Class WAVControl
         Try
             ' The level is scaled the same way, taken as a fraction of Maximum, and applied to
             ' Int32.MaxValue. A full-scale level gives 2147483647.
-            Dim filter As IAudioFilter = New NormalizationFilter(percent, theStream, CInt((lvlSetting.hsbLevel.Value - 1 + lvlSetting.hsbLevel.LargeChange) / lvlSetting.hsbLevel.Maximum * 2147483647))
+            Dim filter As IAudioFilter = New NormalizationFilter(percent, theStream, CInt((lvlSetting.hsbLevel.Value - 1 + lvlSetting.hsbLevel.LargeChange) / lvlSetting.hsbLevel.Maximum * Integer.MaxValue))
         Catch exc As Exception
             MessageBox.Show(exc.Message)
         End Try
