@@ -62,7 +62,7 @@ Public Class AudioStream
         Dim byteStart, byteEnd As Long
         Dim accSize As Long = 0
         Dim i, m As Integer
-        Dim s1 As Long
+        Dim sampleNum As Long
         Dim high As Integer
         Dim outData() As Byte
         Dim sampleInt32 As Integer
@@ -109,10 +109,10 @@ Public Class AudioStream
                         sOfst = 0
                         ' The chunk starts inside the range, so its first byte is at sample
                         ' accSize / nBlockAlign, e.g. 4000 / 4 = 1000.
-                        s1 = Math.Floor(accSize / format.nBlockAlign)
+                        sampleNum = Math.Floor(accSize / format.nBlockAlign)
                     Else
                         sOfst = byteStart - accSize
-                        s1 = sampleStart
+                        sampleNum = sampleStart
                     End If
                     If (accSize + data.getSize > byteEnd) Then
                         sSize = byteEnd - sOfst - accSize
@@ -123,7 +123,7 @@ Public Class AudioStream
                     i = 0
                     ' One pass per block, i.e. one sample of every channel; channelNum picks the
                     ' offset inside the block, e.g. channel 1 of 16-bit audio is bytes 2 and 3.
-                    While (i < srcData.Length And s1 <= sampleEnd)
+                    While (i < srcData.Length And sampleNum <= sampleEnd)
                         Select Case (format.wBitsPerSamples)
                             Case 16
                                 ' Each width is moved to the top of 32 bits: 16-bit times 65536,
@@ -145,8 +145,8 @@ Public Class AudioStream
                         Else
                             sampleInt32 = tmpSample
                         End If
-                        DataConverter.writeInt32(outData, DataConverter.uInt2Int((s1 - sampleStart) * 4), sampleInt32)
-                        s1 += 1
+                        DataConverter.writeInt32(outData, DataConverter.uInt2Int((sampleNum - sampleStart) * 4), sampleInt32)
+                        sampleNum += 1
                         i = i + format.nBlockAlign
                     End While
                 Else
